@@ -249,7 +249,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         CloseView()
 
         If removeMenuItems Then
-            RemoveMenuItems()
+            Me.RemoveMenuItems()
         End If
 
         If TypeOf View Is IDisposable Then

@@ -10,7 +10,7 @@ Imports TALMEBEX.ClinicServicesDataModule.Interface
 Imports TALMEBEX.UIOutputImageController.Interface
 Imports TALMEBEX.UIOutputImageController.Interface.BusinessEntities
 Imports System.Drawing
-Partial Public MustInherit Class ClinicServicePresenter(Of TView As Infrastructure.Interface.IView)
+Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     Inherits Infrastructure.Interface.Presenter(Of TView)
 
 #Region " Events "

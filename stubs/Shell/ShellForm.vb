@@ -1,0 +1,140 @@
+' Stand-in for the smart-client shell: its window, its start-up code and the services it hands the modules.
+Imports System.IO
+Imports Microsoft.Practices.CompositeUI
+Imports Microsoft.Practices.CompositeUI.EventBroker
+Imports Microsoft.Practices.CompositeUI.Services
+Imports Microsoft.Practices.CompositeUI.WinForms
+Imports SCSFContrib.CompositeUI.WinForms.Workspaces
+Imports ShellServices
+Imports TALMEBEX.Infrastructure.Interface
+Imports TALMEBEX.CacheConfigController.Interface.Services
+Imports TALMEBEX.ClinicServicesDataModule.Interface.Services
+Imports TALMEBEX.ForwardFacingIDController.Interface.Services
+Imports TALMEBEX.LoginController.Interface.Services
+Imports TALMEBEX.SecurityController.Interface.Services
+Imports TALMEBEX.SystemParameterController.Interface.Services
+
+Public Class Program
+    <STAThread()>
+    Public Shared Sub Main(ByVal args As String())
+        Application.EnableVisualStyles()
+        Dim data As String = If(args.Length > 0, args(0), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"))
+        Application.Run(ShellForm.Start(data))
+    End Sub
+End Class
+
+''' <summary>
+''' The shell's window: the outlook bar on the left, the screens on the right, menus, toolbar and status bar.
+''' </summary>
+Public Class ShellForm
+    Inherits Form
+
+    Public ReadOnly RootWorkItem As New WorkItem()
+    Public ReadOnly Data As DataFolder
+    Public ReadOnly Login As LoginService
+    Public ReadOnly LeftWorkspace As New OutlookBarWorkspace() With {.Dock = DockStyle.Fill}
+    Public ReadOnly MainWorkspace As New DeckWorkspace() With {.Dock = DockStyle.Fill}
+    Public ReadOnly MainMenu As New MenuStrip()
+    Public ReadOnly FileMenu As New ToolStripMenuItem("&File")
+    Public ReadOnly MainToolbar As New ToolStrip()
+    Public ReadOnly StatusLabel As New ToolStripStatusLabel("Ready")
+
+    <EventPublication("LoadCS", PublicationScope.Global)>
+    Public Event LoadCS As EventHandler(Of System.EventArgs)
+    <EventPublication("ClinicChanged", PublicationScope.Global)>
+    Public Event ClinicChanged As EventHandler(Of EventArgs(Of String))
+
+    ''' <summary>
+    ''' Creates the shell on a data folder: its work item, services, workspaces and sites, then loads
+    ''' the modules of ShellCatalog.xml.
+    ''' </summary>
+    Public Shared Function Start(ByVal dataPath As String) As ShellForm
+        Dim shell As New ShellForm(New DataFolder(dataPath))
+        Dim catalog As New XmlCatalogModuleEnumerator(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ShellCatalog.xml"))
+        Dim loader As IModuleLoaderService = shell.RootWorkItem.Services.Get(Of IModuleLoaderService)()
+        loader.Load(shell.RootWorkItem, catalog.EnumerateModules())
+        Return shell
+    End Function
+
+    Private Sub New(ByVal data As DataFolder)
+        Me.Data = data
+        Text = "Clinic Services"
+        Size = New Size(1000, 700)
+        Dim split As New SplitContainer() With {.Dock = DockStyle.Fill, .SplitterDistance = 220}
+        split.Panel1.Controls.Add(LeftWorkspace)
+        split.Panel2.Controls.Add(MainWorkspace)
+        Dim status As New StatusStrip()
+        status.Items.Add(StatusLabel)
+        FileMenu.DropDownItems.Add("Change &Clinic...", Nothing, Sub() ChooseClinic())
+        MainMenu.Items.Add(FileMenu)
+        Controls.Add(split)
+        Controls.Add(MainToolbar)
+        Controls.Add(MainMenu)
+        Controls.Add(status)
+        MainMenuStrip = MainMenu
+
+        Login = New LoginService(data)
+        Dim dataModule As New ClinicServicesDataModuleService(data, Login)
+        Dim catalog As New XmlCatalogModuleEnumerator()
+        With RootWorkItem.Services
+            .Add(Of IModuleEnumerator)(catalog)
+            .Add(Of TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore)(catalog)
+            .Add(Of IModuleLoaderService)(New ModuleLoaderService())
+            .Add(Of ISystemParameterService)(New SystemParameterService(data))
+            .Add(Of ILoginService)(Login)
+            .Add(Of ISecurityService)(New SecurityService(data, Login))
+            .Add(Of IForwardFacingIDService)(New ForwardFacingIDService(data))
+            .Add(Of ICacheConfigService)(New CacheConfigService(dataModule))
+            .Add(Of IClinicServicesDataModuleService)(dataModule)
+        End With
+        LeftWorkspace.WorkItem = RootWorkItem
+        RootWorkItem.Workspaces.Add(LeftWorkspace, "LeftWorkspace")
+        RootWorkItem.Workspaces.Add(MainWorkspace, "MainWorkspace")
+        RootWorkItem.UIExtensionSites.RegisterSite("MainToolbar", MainToolbar)
+        RootWorkItem.UIExtensionSites.RegisterSite("FileMenu", FileMenu.DropDownItems)
+        RootWorkItem.Items.Add(dataModule, "ClinicServicesDataModule")
+        RootWorkItem.Items.Add(Me, "Shell")
+    End Sub
+
+    <EventSubscription("StatusUpdate", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnStatusUpdate(ByVal sender As Object, ByVal e As EventArgs(Of String))
+        StatusLabel.Text = e.Data
+    End Sub
+
+    ''' <summary>
+    ''' The outlook bar's Clinic Services group asks for the pane; the shell opens it.
+    ''' </summary>
+    <EventSubscription("RequestCS", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnRequestCS(ByVal sender As Object, ByVal e As System.EventArgs)
+        RaiseEvent LoadCS(Me, System.EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the business area's message, the parameter BusinessAreaMessage.(area), in the status bar.
+    ''' </summary>
+    <EventSubscription("ShowBusinessAreaMessage", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnShowBusinessAreaMessage(ByVal sender As Object, ByVal e As EventArgs(Of String))
+        Dim message = RootWorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter("BusinessAreaMessage." & e.Data)
+        If message IsNot Nothing Then StatusLabel.Text = message.CharacterValue
+    End Sub
+
+    ''' <summary>
+    ''' Moves the user to another clinic of clinics.xml and tells the modules.
+    ''' </summary>
+    Public Sub ChangeClinic(ByVal clinic As Clinic)
+        Login.ChangeClinic(clinic)
+        Text = "Clinic Services - " & clinic.Name
+        RaiseEvent ClinicChanged(Me, New EventArgs(Of String)("CS"))
+    End Sub
+
+    Private Sub ChooseClinic()
+        Dim clinics As List(Of Clinic) = Data.Read(Of Clinic)("clinics.xml", "Clinic")
+        Using dialog As New Form() With {.Text = "Change Clinic", .Size = New Size(300, 120), .StartPosition = FormStartPosition.CenterParent}
+            Dim list As New ComboBox() With {.Dock = DockStyle.Top, .DropDownStyle = ComboBoxStyle.DropDownList, .DisplayMember = "Name", .DataSource = clinics}
+            Dim ok As New Button() With {.Text = "OK", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.OK}
+            dialog.Controls.AddRange(New Control() {list, ok})
+            dialog.AcceptButton = ok
+            If dialog.ShowDialog(Me) = DialogResult.OK AndAlso list.SelectedItem IsNot Nothing Then ChangeClinic(CType(list.SelectedItem, Clinic))
+        End Using
+    End Sub
+End Class

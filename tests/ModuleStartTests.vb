@@ -1,0 +1,34 @@
+''' <summary>
+''' Jobs 1–3: the module loads into the shell, opens Clinic Services and follows clinic changes.
+''' </summary>
+Public Class ModuleStartTests
+
+    <Fact>
+    Public Sub LoadingTheModuleAddsTheClinicServicesGroupEnabledByAreaAccess()
+        Using harness As New ShellHarness()
+            harness.Start()
+            Dim group = harness.Shell.LeftWorkspace.Groups.Single()
+            Assert.Equal("Clinic Services", group.Title)
+            Assert.True(group.Enabled)
+        End Using
+        Using harness As New ShellHarness()
+            harness.Edit("security.xml", Sub(root) root.Elements("Area").Remove())
+            harness.Start()
+            Assert.False(harness.Shell.LeftWorkspace.Groups.Single().Enabled)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpeningClinicServicesShowsTheTreeAndOpensTheSimpleSearch()
+        Using harness As New ShellHarness()
+            harness.Start()
+            Dim tree = harness.OpenClinicServices()
+            Assert.Equal("Search", tree.Nodes(0).Text)
+            Assert.True(tree.Nodes(0).IsExpanded)
+            Assert.Equal(New String() {"nodeClinicServicesSearchSimple", "SelectSearchNode", "BringToFrontSystemMessages"}, harness.Topics)
+            Assert.Same(harness.Node("nodeClinicServicesSearchSimple"), tree.SelectedNode)
+            Assert.Equal("Clinic Services: remember to verify income.", harness.Shell.StatusLabel.Text)
+        End Using
+    End Sub
+
+End Class
