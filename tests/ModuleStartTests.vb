@@ -1,5 +1,6 @@
+Imports TALMEBEX.Infrastructure.Interface
 ''' <summary>
-''' Jobs 1–3: the module loads into the shell, opens Clinic Services and follows clinic changes.
+''' Jobs 1-3: the module loads into the shell, opens Clinic Services and follows clinic changes.
 ''' </summary>
 Public Class ModuleStartTests
 
@@ -28,6 +29,29 @@ Public Class ModuleStartTests
             Assert.Equal(New String() {"nodeClinicServicesSearchSimple", "SelectSearchNode", "BringToFrontSystemMessages"}, harness.Topics)
             Assert.Same(harness.Node("nodeClinicServicesSearchSimple"), tree.SelectedNode)
             Assert.Equal("Clinic Services: remember to verify income.", harness.Shell.StatusLabel.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ChangingClinicReappliesAccessOrClosesTheTree()
+        Using harness As New ShellHarness()
+            harness.Start()
+            harness.OpenClinicServices()
+            harness.Publish("Set Family Search ID", New EventArgs(Of Guid, Integer)(ShellHarness.NorthFamily, 0))
+            harness.Topics.Clear()
+            harness.Shell.ChangeClinic(harness.Clinic("South Clinic"))
+            Assert.True(harness.Shell.LeftWorkspace.Groups.Single().Enabled)
+            Assert.Null(harness.DataModule.BenefitFamily)
+            Assert.Equal(New String() {"nodeClinicServicesSearchSimple", "SelectSearchNode", "BringToFrontSystemMessages"}, harness.Topics)
+            Assert.True(harness.NoAccess("nodeClinicServicesNewFamily"))
+
+            harness.Shell.ChangeClinic(harness.Clinic("River Clinic"))
+            Assert.False(harness.Shell.LeftWorkspace.Groups.Single().Enabled)
+            Assert.Null(harness.Navigation)
+
+            harness.Shell.ChangeClinic(harness.Clinic("North Clinic"))
+            harness.OpenClinicServices()
+            Assert.False(harness.NoAccess("nodeClinicServicesNewFamily"))
         End Using
     End Sub
 

@@ -10,12 +10,33 @@ Imports TALMEBEX.Infrastructure.Interface
 ''' Starts the stand-in shell, as its Main does, on a copy of its data folder that a test may edit,
 ''' and reads back what the window shows.
 ''' </summary>
-Public Class ShellHarness
+Partial Public Class ShellHarness
     Implements IDisposable
 
     Public ReadOnly DataPath As String = Path.Combine(Path.GetTempPath(), "cs-tests-" & Guid.NewGuid().ToString("N"))
     Public Shell As ShellForm
     Public ReadOnly Topics As New List(Of String)
+
+    Public Shared ReadOnly NorthFamily As New Guid("f0000000-0000-0000-0000-000000000001")
+    Public Shared ReadOnly RiverFamily As New Guid("f0000000-0000-0000-0000-000000000002")
+
+    ''' <summary>
+    ''' Publishes a topic as another part of the program does.
+    ''' </summary>
+    Public Sub Publish(ByVal topic As String, ByVal e As System.EventArgs)
+        Shell.RootWorkItem.EventTopics(topic).Fire(Me, e, Nothing, PublicationScope.Global)
+        Application.DoEvents()
+    End Sub
+
+    Public ReadOnly Property DataModule As TALMEBEX.ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService
+        Get
+            Return Shell.RootWorkItem.Services.Get(Of TALMEBEX.ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
+        End Get
+    End Property
+
+    Public Function Clinic(ByVal name As String) As ShellServices.Clinic
+        Return Shell.Data.Read(Of ShellServices.Clinic)("clinics.xml", "Clinic").Single(Function(c) c.Name = name)
+    End Function
 
     Public Sub New()
         Directory.CreateDirectory(DataPath)
@@ -159,6 +180,23 @@ Public Class ShellHarness
     <EventSubscription("CloseYourView")>
     Public Sub On8()
         Topics.Add("CloseYourView")
+    End Sub
+
+    ''' <summary>
+    ''' Set to False to have the open screen refuse the next change of area.
+    ''' </summary>
+    Public AllowAreaChange As Boolean = True
+    Public ReadOnly AreasAsked As New List(Of String)
+
+    <EventSubscription("ChangingCSUIArea")>
+    Public Sub OnChangingArea(ByVal sender As Object, ByVal e As EventArgs(Of String, Boolean))
+        AreasAsked.Add(e.First)
+        e.Second = AllowAreaChange
+    End Sub
+
+    <EventSubscription("Get Family Search ID")>
+    Public Sub OnGetFamily()
+        Topics.Add("Get Family Search ID")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

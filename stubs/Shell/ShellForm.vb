@@ -13,6 +13,16 @@ Imports TALMEBEX.ForwardFacingIDController.Interface.Services
 Imports TALMEBEX.LoginController.Interface.Services
 Imports TALMEBEX.SecurityController.Interface.Services
 Imports TALMEBEX.SystemParameterController.Interface.Services
+Imports TALMEBEX.ErrorMessageController.Interface.Services
+Imports TALMEBEX.UIOutputTemplateController.Interface.Services
+Imports TALMEBEX.SystemAdminProxyService
+Imports TALMEBEX.ClinicProxyService
+Imports TALMEBEX.UIOutPutController.Interface.Services
+Imports TALMEBEX.UIOutputImageController.Interface.Services
+Imports TALMEBEX.SignaturePadPromptController.Interface.Services
+Imports TALMEBEX.SignatureCaptureController.Interface.Services
+Imports TALMEBEX.IncomeGuidelineController.Interface.Services
+Imports TALMEBEX.HIEController.Interface.Services
 
 Public Class Program
     <STAThread()>
@@ -86,6 +96,16 @@ Public Class ShellForm
             .Add(Of IForwardFacingIDService)(New ForwardFacingIDService(data))
             .Add(Of ICacheConfigService)(New CacheConfigService(dataModule))
             .Add(Of IClinicServicesDataModuleService)(dataModule)
+            .Add(Of IErrorMessageService)(New ErrorMessageService(data))
+            .Add(Of IUIOutputTemplateService)(New UIOutputTemplateService(data))
+            .Add(Of ISystemAdminProxyService)(New SystemAdminProxyService(data))
+            .Add(Of IClinicProxyService)(New ClinicProxyService(data))
+            .Add(Of IUIOutputService)(New UIOutputService(data))
+            .Add(Of IUIOutputImageService)(New UIOutputImageService(data))
+            .Add(Of ISignaturePadPromptService)(New SignaturePadPromptService(data))
+            .Add(Of ISignatureCaptureService)(New SignatureCaptureService(data))
+            .Add(Of IIncomeGuidelineService)(New IncomeGuidelineService(data))
+            .Add(Of IHIEService)(New HIEService(data))
         End With
         LeftWorkspace.WorkItem = RootWorkItem
         RootWorkItem.Workspaces.Add(LeftWorkspace, "LeftWorkspace")
@@ -94,6 +114,7 @@ Public Class ShellForm
         RootWorkItem.UIExtensionSites.RegisterSite("FileMenu", FileMenu.DropDownItems)
         RootWorkItem.Items.Add(dataModule, "ClinicServicesDataModule")
         RootWorkItem.Items.Add(Me, "Shell")
+        RootWorkItem.Items.Add(New UnappliedDeltasScreen(), "UnappliedDeltas")
     End Sub
 
     <EventSubscription("StatusUpdate", Thread:=ThreadOption.UserInterface)>

@@ -48,12 +48,10 @@ Namespace Microsoft.Practices.CompositeUI.EventBroker
         Inherits Exception
 
         Public Sub New(topic As String, exceptions As IList(Of Exception))
-            MyBase.New("Subscribers of topic '" & topic & "' threw " & exceptions.Count & " exception(s): " & exceptions(0).Message, exceptions(0))
-            Me.Topic = topic
+            MyBase.New("Subscribers of topic '" & topic & "' threw: " & exceptions(0).Message, exceptions(0))
             Me.Exceptions = New ReadOnlyCollection(Of Exception)(exceptions)
         End Sub
 
-        Public ReadOnly Property Topic As String
         Public ReadOnly Property Exceptions As ReadOnlyCollection(Of Exception)
     End Class
 

@@ -47,9 +47,6 @@ Namespace Microsoft.ServiceModel.Samples
 
         Private ReadOnly _serializer As New DataContractSerializer(GetType(T))
 
-        Public Sub New()
-        End Sub
-
         Public Function Compress(value As T) As Byte()
             Using buffer As New MemoryStream()
                 Using zip As New GZipStream(buffer, CompressionMode.Compress)

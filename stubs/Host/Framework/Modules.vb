@@ -50,10 +50,7 @@ Namespace Microsoft.Practices.CompositeUI.Services
         Public ReadOnly Property Assembly As Assembly
     End Class
 
-    ''' <summary>
-    ''' Reads the modules of a catalog: an XML file where each element with an AssemblyFile
-    ''' attribute names one module, e.g. &lt;Modules&gt;&lt;Module AssemblyFile="CS.dll" /&gt;&lt;/Modules&gt;.
-    ''' </summary>
+    ''' <summary>Reads a catalog: an XML file whose elements with an AssemblyFile attribute each name one module.</summary>
     Public Class XmlCatalogModuleEnumerator
         Implements IModuleEnumerator, TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore
 
@@ -91,10 +88,7 @@ Namespace Microsoft.Practices.CompositeUI.Services
             End Get
         End Property
 
-        ''' <summary>
-        ''' For each module: loads its assembly, builds each ModuleInit subclass in it against the
-        ''' work item (constructor injection) and calls Load.
-        ''' </summary>
+        ''' <summary>Loads each module's assembly, builds its ModuleInit classes against the work item and calls Load.</summary>
         Public Sub Load(workItem As WorkItem, ParamArray modules As IModuleInfo()) Implements IModuleLoaderService.Load
             For Each info As IModuleInfo In modules
                 Dim assembly As Assembly = Assembly.LoadFrom(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, info.AssemblyFile.Trim()))
@@ -114,9 +108,6 @@ Namespace TALMEBEX.Infrastructure.Interface
 
     ''' <summary>Base of a controlled work item's controller: it gets its work item injected and is Run.</summary>
     Public Class WorkItemController
-        Public Sub New()
-        End Sub
-
         <ServiceDependency()> Public Property WorkItem As WorkItem
 
         Public Overridable Sub Run()

@@ -7,10 +7,7 @@ Imports Microsoft.Practices.ObjectBuilder
 
 Namespace Microsoft.Practices.CompositeUI
 
-    ''' <summary>
-    ''' A container of services, items, smart parts, workspaces and UI extension sites; children see
-    ''' their parents' services, workspaces and sites and share the root's event broker.
-    ''' </summary>
+    ''' <summary>Holds services, items, smart parts, workspaces and sites; children see their parents' and share the root's broker.</summary>
     Public Class WorkItem
         Implements IDisposable
 
@@ -58,10 +55,7 @@ Namespace Microsoft.Practices.CompositeUI
             End Get
         End Property
 
-        ''' <summary>
-        ''' The UI context of the thread that created the root; picked up later on that thread if
-        ''' no WinForms context existed yet when the root was created.
-        ''' </summary>
+        ''' <summary>The WinForms context of the thread that created this work item (taken later on that thread if none existed yet).</summary>
         Friend ReadOnly Property UIContext As SynchronizationContext
             Get
                 If _uiContext Is Nothing AndAlso Thread.CurrentThread Is UIThread Then
@@ -144,18 +138,18 @@ Namespace Microsoft.Practices.CompositeUI
 
     ''' <summary>Objects kept by id; adding builds (injects) them and joins them to the event broker.</summary>
     Public Class ItemCollection
-        Private ReadOnly _owner As WorkItem
+        Protected ReadOnly Owner As WorkItem
         Private ReadOnly _items As New Dictionary(Of String, Object)
 
         Friend Sub New(owner As WorkItem)
-            _owner = owner
+            Me.Owner = owner
         End Sub
 
         Public Sub Add(item As Object, id As String)
-            If _items.ContainsKey(id) Then Throw New ArgumentException("An item with id '" & id & "' already exists.", NameOf(id))
-            Builder.Inject(item, _owner)
+            If _items.ContainsKey(id) Then Throw New ArgumentException("The id '" & id & "' is in use.", NameOf(id))
+            Builder.Inject(item, Owner)
             _items.Add(id, item)
-            _owner.Broker.Join(item, _owner)
+            Owner.Broker.Join(item, Owner)
         End Sub
 
         Public Sub Add(item As Object)
@@ -163,8 +157,12 @@ Namespace Microsoft.Practices.CompositeUI
         End Sub
 
         Public Function AddNew(Of T)() As T
-            Dim item As T = DirectCast(Builder.Create(GetType(T), _owner), T)
-            Add(item)
+            Return AddNew(Of T)(Guid.NewGuid().ToString())
+        End Function
+
+        Public Function AddNew(Of T)(id As String) As T
+            Dim item As T = DirectCast(Builder.Create(GetType(T), Owner), T)
+            Add(item, id)
             Return item
         End Function
 
@@ -180,15 +178,19 @@ Namespace Microsoft.Practices.CompositeUI
             End Get
         End Property
 
-        Public Sub Remove(item As Object)
-            For Each pair As KeyValuePair(Of String, Object) In _items
-                If Object.Equals(pair.Value, item) Then
-                    _items.Remove(pair.Key)
-                    _owner.Broker.Leave(pair.Value)
-                    Return
-                End If
-            Next
+        ''' <summary>Removes the item equal to the one given; it leaves the event broker.</summary>
+        Public Overridable Sub Remove(item As Object)
+            Dim removed As Object = Take(item)
+            If removed IsNot Nothing Then Owner.Broker.Leave(removed)
         End Sub
+
+        Protected Function Take(item As Object) As Object
+            Dim id As String = _items.FirstOrDefault(Function(p) Object.Equals(p.Value, item)).Key
+            If id Is Nothing Then Return Nothing
+            Dim taken As Object = _items(id)
+            _items.Remove(id)
+            Return taken
+        End Function
 
         Friend ReadOnly Property Values As IEnumerable(Of Object)
             Get
@@ -197,45 +199,17 @@ Namespace Microsoft.Practices.CompositeUI
         End Property
     End Class
 
+    ''' <summary>The work item's smart parts (views); Remove takes one out but it stays in the event broker.</summary>
     Public Class SmartPartCollection
-        Private ReadOnly _owner As WorkItem
-        Private ReadOnly _parts As New Dictionary(Of String, Object)
+        Inherits ItemCollection
 
         Friend Sub New(owner As WorkItem)
-            _owner = owner
+            MyBase.New(owner)
         End Sub
 
-        Public Function AddNew(Of TSmartPart)() As TSmartPart
-            Return AddNew(Of TSmartPart)(Guid.NewGuid().ToString())
-        End Function
-
-        Public Function AddNew(Of TSmartPart)(id As String) As TSmartPart
-            If _parts.ContainsKey(id) Then Throw New ArgumentException("A smart part with id '" & id & "' already exists.", NameOf(id))
-            Dim part As TSmartPart = DirectCast(Builder.Create(GetType(TSmartPart), _owner), TSmartPart)
-            Builder.Inject(part, _owner)
-            _parts.Add(id, part)
-            _owner.Broker.Join(part, _owner)
-            Return part
-        End Function
-
-        Default Public ReadOnly Property Item(id As String) As Object
-            Get
-                Dim value As Object = Nothing
-                _parts.TryGetValue(id, value)
-                Return value
-            End Get
-        End Property
-
-        Public Sub Remove(smartPart As Object)
-            Dim id As String = _parts.FirstOrDefault(Function(p) p.Value Is smartPart).Key
-            If id IsNot Nothing Then _parts.Remove(id)
+        Public Overrides Sub Remove(smartPart As Object)
+            Take(smartPart)
         End Sub
-
-        Friend ReadOnly Property Values As IEnumerable(Of Object)
-            Get
-                Return _parts.Values
-            End Get
-        End Property
     End Class
 
     Public Class WorkItemCollection
@@ -357,9 +331,6 @@ Namespace Microsoft.Practices.CompositeUI
 
     ''' <summary>Base of a module's initializer: built by the module loader, then Load is called.</summary>
     Public Class ModuleInit
-        Public Sub New()
-        End Sub
-
         Public Overridable Sub Load()
         End Sub
     End Class
@@ -369,10 +340,7 @@ Namespace Microsoft.Practices.CompositeUI
         Inherits Attribute
     End Class
 
-    ''' <summary>
-    ''' The object builder: creates objects through their injection constructor and fills their
-    ''' ServiceDependency and CreateNew properties from a work item.
-    ''' </summary>
+    ''' <summary>The object builder: constructor injection, then ServiceDependency and CreateNew properties.</summary>
     Friend NotInheritable Class Builder
         Private Const AnyInstance As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
 
@@ -380,7 +348,7 @@ Namespace Microsoft.Practices.CompositeUI
         Public Shared Function Create(type As Type, workItem As WorkItem) As Object
             Dim ctor As ConstructorInfo = type.GetConstructors(AnyInstance).FirstOrDefault(Function(c) c.IsDefined(GetType(InjectionConstructorAttribute), False))
             If ctor Is Nothing Then ctor = type.GetConstructor(AnyInstance, Nothing, Type.EmptyTypes, Nothing)
-            If ctor Is Nothing Then Throw New MissingMethodException(type.FullName & " has no injection or parameterless constructor.")
+            If ctor Is Nothing Then Throw New MissingMethodException(type.FullName & " has no usable constructor.")
             Dim args As Object() = ctor.GetParameters().Select(Function(p) workItem.Services.Get(p.ParameterType, True)).ToArray()
             Return ctor.Invoke(args)
         End Function

@@ -96,6 +96,7 @@ Namespace SCSFContrib.CompositeUI.WinForms.Workspaces
         Friend Sub New(smartPart As Object, info As OutlookBarSmartPartInfo)
             Me.SmartPart = smartPart
             Me.Info = info
+            Title = info.Title
             Button = New Button With {.Text = info.Title, .Image = info.Image, .Enabled = info.Enabled,
                 .ImageAlign = ContentAlignment.MiddleLeft, .TextImageRelation = TextImageRelation.ImageBeforeText}
             Panel = New Panel With {.Visible = False}
@@ -105,12 +106,7 @@ Namespace SCSFContrib.CompositeUI.WinForms.Workspaces
         Public ReadOnly Property Info As OutlookBarSmartPartInfo
         Public ReadOnly Property Button As Button
         Public ReadOnly Property Panel As Panel
-
         Public ReadOnly Property Title As String
-            Get
-                Return Info.Title
-            End Get
-        End Property
 
         Public ReadOnly Property Enabled As Boolean
             Get
@@ -119,10 +115,7 @@ Namespace SCSFContrib.CompositeUI.WinForms.Workspaces
         End Property
     End Class
 
-    ''' <summary>
-    ''' An outlook-style bar: a stack of group buttons; the active group's panel fills the space
-    ''' below its button. Clicking a button activates its group and publishes the info's topics.
-    ''' </summary>
+    ''' <summary>An outlook-style bar of group buttons; the active group's panel fills the space below its button.</summary>
     Public Class OutlookBarWorkspace
         Inherits Panel
         Implements IWorkspace
@@ -164,10 +157,7 @@ Namespace SCSFContrib.CompositeUI.WinForms.Workspaces
             Return _parts.Contains(smartPart)
         End Function
 
-        ''' <summary>
-        ''' A smart part giving an OutlookBarSmartPartInfo gets a group of its own; any other goes
-        ''' into the active group's panel.
-        ''' </summary>
+        ''' <summary>A smart part giving an OutlookBarSmartPartInfo gets a group; any other goes into the active group's panel.</summary>
         Public Overloads Sub Show(smartPart As Object) Implements IWorkspace.Show
             Dim provider As ISmartPartInfoProvider = TryCast(smartPart, ISmartPartInfoProvider)
             Dim info As OutlookBarSmartPartInfo = Nothing
