@@ -6,6 +6,8 @@ Imports TALMEBEX.CSViewModule
 Imports TALMEBEX.Infrastructure.Control
 Imports TALMEBEX.Infrastructure.Interface
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Starts the stand-in shell, as its Main does, on a copy of its data folder that a test may edit,
 ''' and reads back what the window shows.
@@ -62,6 +64,10 @@ Partial Public Class ShellHarness
     ''' Starts the shell, shows its window and records the topics the module publishes.
     ''' </summary>
     Public Function Start() As ShellForm
+        ' The module reads its catalogs from the program's folder, which under the test host is the host's.
+        For Each catalog As String In {"CSCatalog.xml", "CSEBTCatalog.xml", "CSFICatalog.xml"}
+            System.IO.File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, catalog), Path.Combine(Application.StartupPath, catalog), True)
+        Next
         Shell = ShellForm.Start(DataPath)
         Shell.RootWorkItem.Items.Add(Me)
         Shell.Show()

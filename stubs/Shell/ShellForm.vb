@@ -42,7 +42,7 @@ Public Class ShellForm
     Public ReadOnly RootWorkItem As New WorkItem()
     Public ReadOnly Data As DataFolder
     Public ReadOnly Login As LoginService
-    Public ReadOnly LeftWorkspace As New OutlookBarWorkspace() With {.Dock = DockStyle.Fill}
+    Public ReadOnly LeftWorkspace As New OutlookBarWorkspace() With {.Dock = DockStyle.Left, .Width = 220}
     Public ReadOnly MainWorkspace As New DeckWorkspace() With {.Dock = DockStyle.Fill}
     Public ReadOnly MainMenu As New MenuStrip()
     Public ReadOnly FileMenu As New ToolStripMenuItem("&File")
@@ -70,14 +70,13 @@ Public Class ShellForm
         Me.Data = data
         Text = "Clinic Services"
         Size = New Size(1000, 700)
-        Dim split As New SplitContainer() With {.Dock = DockStyle.Fill, .SplitterDistance = 220}
-        split.Panel1.Controls.Add(LeftWorkspace)
-        split.Panel2.Controls.Add(MainWorkspace)
         Dim status As New StatusStrip()
         status.Items.Add(StatusLabel)
         FileMenu.DropDownItems.Add("Change &Clinic...", Nothing, Sub() ChooseClinic())
         MainMenu.Items.Add(FileMenu)
-        Controls.Add(split)
+        Controls.Add(MainWorkspace)
+        Controls.Add(New Splitter())
+        Controls.Add(LeftWorkspace)
         Controls.Add(MainToolbar)
         Controls.Add(MainMenu)
         Controls.Add(status)
