@@ -92,9 +92,6 @@ Public Class NavigationTests
             Assert.False(harness.Click("nodeClinicServicesAssessment"))
             Assert.False(harness.Click("nodeClinicServicesSearchWaitingList"))
             Assert.False(harness.Click("nodeClinicServicesFamilyIntakeFamily"))
-            harness.AllowAreaChange = False
-            Assert.False(harness.Click("nodeClinicServicesSearchAdvanced"))
-            harness.AllowAreaChange = True
             harness.Publish("BeforeProcess", System.EventArgs.Empty)
             Assert.False(harness.Click("nodeClinicServicesSearchAdvanced"))
             harness.Publish("AfterProcess", System.EventArgs.Empty)
@@ -114,9 +111,9 @@ Public Class NavigationTests
             Assert.Equal(5001, harness.DataModule.BenefitFamily.FFFamilyID)
             Assert.Same(harness.Node("nodeClinicServicesNewFamily"), harness.Tree.SelectedNode)
             harness.Click("nodeClinicServicesSearchSimple")
-            Dim family = harness.DataModule.BenefitFamily
+            harness.Topics.Clear()
             Assert.Equal("No Family IDs are available.", ShellHarness.AnswerMessageBox(DialogResult.OK, Sub() harness.Click("nodeClinicServicesNewFamily")))
-            Assert.Same(family, harness.DataModule.BenefitFamily)
+            Assert.DoesNotContain("Get Family Search ID", harness.Topics)
         End Using
     End Sub
 

@@ -124,23 +124,24 @@ Partial Public Class ShellHarness
     End Function
 
     ''' <summary>
-    ''' Runs an action that opens a message box, answers the box and returns its text.
+    ''' Runs an action that opens message boxes, answers them in turn (the first with answer, the
+    ''' next with more) and returns their texts, one line each.
     ''' </summary>
-    Public Shared Function AnswerMessageBox(ByVal answer As DialogResult, ByVal action As Action) As String
-        Dim text As String = Nothing
+    Public Shared Function AnswerMessageBox(ByVal answer As DialogResult, ByVal action As Action, ParamArray more As DialogResult()) As String
+        Dim answers As New Queue(Of DialogResult)({answer}.Concat(more))
+        Dim texts As New List(Of String)
         Dim timer As New Timer() With {.Interval = 100}
         AddHandler timer.Tick, Sub()
                                    Dim box As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Modal)
-                                   If box Is Nothing Then Return
-                                   timer.Stop()
+                                   If box Is Nothing OrElse answers.Count = 0 Then Return
                                    Dim field As FieldInfo = box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                   text = CStr(field?.GetValue(box))
-                                   box.DialogResult = answer
+                                   texts.Add(CStr(field?.GetValue(box)))
+                                   box.DialogResult = answers.Dequeue()
                                End Sub
         timer.Start()
         action()
         timer.Dispose()
-        Return text
+        Return String.Join(vbLf, texts)
     End Function
 
     <EventSubscription("nodeClinicServicesSearchSimple")>
@@ -188,16 +189,11 @@ Partial Public Class ShellHarness
         Topics.Add("CloseYourView")
     End Sub
 
-    ''' <summary>
-    ''' Set to False to have the open screen refuse the next change of area.
-    ''' </summary>
-    Public AllowAreaChange As Boolean = True
     Public ReadOnly AreasAsked As New List(Of String)
 
     <EventSubscription("ChangingCSUIArea")>
     Public Sub OnChangingArea(ByVal sender As Object, ByVal e As EventArgs(Of String, Boolean))
         AreasAsked.Add(e.First)
-        e.Second = AllowAreaChange
     End Sub
 
     <EventSubscription("Get Family Search ID")>

@@ -48,9 +48,12 @@ Public Class ShellForm
     Public ReadOnly FileMenu As New ToolStripMenuItem("&File")
     Public ReadOnly MainToolbar As New ToolStrip()
     Public ReadOnly StatusLabel As New ToolStripStatusLabel("Ready")
+    Public ReadOnly Messages As New ListBox() With {.Dock = DockStyle.Bottom, .Height = 60}
 
     <EventPublication("LoadCS", PublicationScope.Global)>
     Public Event LoadCS As EventHandler(Of System.EventArgs)
+    <EventPublication("BeforeCardActivities", PublicationScope.Global)>
+    Public Event BeforeCardActivities As EventHandler(Of EventArgs(Of Boolean))
     <EventPublication("ClinicChanged", PublicationScope.Global)>
     Public Event ClinicChanged As EventHandler(Of EventArgs(Of String))
 
@@ -75,6 +78,7 @@ Public Class ShellForm
         FileMenu.DropDownItems.Add("Change &Clinic...", Nothing, Sub() ChooseClinic())
         MainMenu.Items.Add(FileMenu)
         Controls.Add(MainWorkspace)
+        Controls.Add(Messages)
         Controls.Add(New Splitter())
         Controls.Add(LeftWorkspace)
         Controls.Add(MainToolbar)
@@ -137,6 +141,121 @@ Public Class ShellForm
         Dim message = RootWorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter("BusinessAreaMessage." & e.Data)
         If message IsNot Nothing Then StatusLabel.Text = message.CharacterValue
     End Sub
+
+#Region " Menus built from the module's topics "
+
+    ''' <summary>
+    ''' The main menu of that name, added (at the index, when given) if it is not there yet.
+    ''' </summary>
+    Private Function TopMenu(ByVal name As String, ByVal text As String, Optional ByVal index As Integer = -1) As ToolStripMenuItem
+        Dim menu As ToolStripMenuItem = MainMenu.Items.OfType(Of ToolStripMenuItem)().FirstOrDefault(Function(m) m.Name = name)
+        If menu Is Nothing Then
+            menu = New ToolStripMenuItem(text) With {.Name = name}
+            MainMenu.Items.Insert(If(index < 0 OrElse index > MainMenu.Items.Count, MainMenu.Items.Count, index), menu)
+        End If
+        Return menu
+    End Function
+
+    <EventSubscription("MainMenuEdit", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnMainMenuEdit(ByVal sender As Object, ByVal e As EventArgs(Of String))
+        TopMenu("Edit", "&" & e.Data)
+    End Sub
+
+    <EventSubscription("MainMenuView", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnMainMenuView(ByVal sender As Object, ByVal e As EventArgs(Of String))
+        TopMenu("View", "&" & e.Data)
+    End Sub
+
+    ''' <summary>
+    ''' The Printout menu, under the name and at the index the module gives.
+    ''' </summary>
+    <EventSubscription("MainMenuPrintout", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnMainMenuPrintout(ByVal sender As Object, ByVal e As EventArgs(Of String, Integer))
+        TopMenu(e.First, "&Printout", e.Second)
+    End Sub
+
+    <EventSubscription("FileMenuUpdate", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnFileMenuUpdate(ByVal sender As Object, ByVal e As EventArgs(Of ToolStripMenuItem))
+        FileMenu.DropDownItems.Add(e.Data)
+    End Sub
+
+    <EventSubscription("ViewMenuUpdate", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnViewMenuUpdate(ByVal sender As Object, ByVal e As EventArgs(Of ToolStripMenuItem))
+        TopMenu("View", "&View").DropDownItems.Add(e.Data)
+    End Sub
+
+    <EventSubscription("PrintMenuUpdate", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnPrintMenuUpdate(ByVal sender As Object, ByVal e As EventArgs(Of ToolStripMenuItem))
+        TopMenu("Pout", "&Printout").DropDownItems.Add(e.Data)
+    End Sub
+
+    ''' <summary>
+    ''' Takes the File menu items tagged with the given text away.
+    ''' </summary>
+    <EventSubscription("FileMenuDelete", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnFileMenuDelete(ByVal sender As Object, ByVal e As EventArgs(Of String))
+        For Each item As ToolStripItem In FileMenu.DropDownItems.Cast(Of ToolStripItem)().Where(Function(i) e.Data.Equals(i.Tag)).ToList()
+            FileMenu.DropDownItems.Remove(item)
+        Next
+    End Sub
+
+    <EventSubscription("PrintoutMenuClear", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnPrintoutMenuClear()
+        MainMenu.Items.OfType(Of ToolStripMenuItem)().FirstOrDefault(Function(m) m.Name = "Pout")?.DropDownItems.Clear()
+    End Sub
+
+    <EventSubscription("EditMenuDelete", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnEditMenuDelete()
+        MainMenu.Items.RemoveByKey("Edit")
+    End Sub
+
+    <EventSubscription("ViewMenuDelete", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnViewMenuDelete()
+        MainMenu.Items.RemoveByKey("View")
+    End Sub
+
+    <EventSubscription("PrintoutMenuDelete", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnPrintoutMenuDelete()
+        MainMenu.Items.RemoveByKey("Pout")
+    End Sub
+
+    <EventSubscription("CActMenuDelete", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnCardActivitiesMenuDelete()
+        MainMenu.Items.RemoveByKey("CardActivities")
+    End Sub
+
+    ''' <summary>
+    ''' The Card Activities menu: each activity is enabled by its permission level (numeric text, 0 = none).
+    ''' </summary>
+    <EventSubscription("MainMenuCAct", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnMainMenuCardActivities(ByVal sender As Object, ByVal e As EventArgs(Of String, String, String, String, String))
+        Dim menu As ToolStripMenuItem = TopMenu("CardActivities", "&Card Activities")
+        menu.DropDownItems.Clear()
+        Dim levels As String() = {e.First, e.Second, e.Third, e.Fourth, e.Fifth}
+        Dim names As String() = {"Card Balance", "Unlock PIN", "Benefit Inquiry", "Print Family Food Benefits", "Change PIN"}
+        For index As Integer = 0 To 4
+            Dim item As New ToolStripMenuItem(names(index)) With {.Enabled = levels(index) <> "0"}
+            AddHandler item.Click, Sub(s, a) StartCardActivity(CType(s, ToolStripMenuItem).Text)
+            menu.DropDownItems.Add(item)
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Asks the open screen first (it may save or reload the family), then starts the activity.
+    ''' </summary>
+    Public Sub StartCardActivity(ByVal activity As String)
+        Dim e As New EventArgs(Of Boolean)(True)
+        RaiseEvent BeforeCardActivities(Me, e)
+        If e.Data Then StatusLabel.Text = activity
+    End Sub
+
+    <EventSubscription("ShowMessages", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnShowMessages(ByVal sender As Object, ByVal e As EventArgs(Of TALMEBEX.Infrastructure.Interface.BusinessEntities.ClientList(Of TALMEBEX.ErrorMessageController.Interface.BusinessEntities.cErrorMessage)))
+        Messages.Items.Clear()
+        Messages.Items.AddRange(e.Data.Select(Function(m) m.PublicErrorDc).ToArray())
+    End Sub
+
+#End Region
 
     ''' <summary>
     ''' Moves the user to another clinic of clinics.xml and tells the modules.

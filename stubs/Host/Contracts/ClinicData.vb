@@ -33,10 +33,20 @@ Namespace TALMEBEX.ClinicServicesDataModule
             Controls.Add(ParticipantHeader)
         End Sub
 
+        <Microsoft.Practices.CompositeUI.ServiceDependency()>
+        Public Property DataModule As [Interface].Services.IClinicServicesDataModuleService
+
         ''' <summary>
-        ''' Fills the participant header from the data module's loaded family.
+        ''' Fills the participant header with the loaded family's participants, all of them while
+        ''' over-age and deceased ones are shown.
         ''' </summary>
-        Public Overridable Sub BindParticipantData()
+        Public Sub BindParticipantData()
+            Dim family As BenefitFamily = DataModule.BenefitFamily
+            If family Is Nothing Then
+                ParticipantHeader.DataSource = Nothing
+            Else
+                ParticipantHeader.DataSource = If(DataModule.ShowingOverAgeAndDeceased, family.AllParticipants, family.CurrentParticipants)
+            End If
         End Sub
 
         ''' <summary>

@@ -25,9 +25,10 @@ Namespace TALMEBEX.Infrastructure.Interface
         End Sub
 
         ''' <summary>
-        ''' Closes the view in every workspace that shows it.
+        ''' Prepares the view to close, then closes it in every workspace that shows it.
         ''' </summary>
         Protected Sub CloseView()
+            PrepareToClose()
             For Each workspace As IWorkspace In WorkItem.RootWorkItem.Workspaces
                 If workspace.Contains(View) Then workspace.Close(View)
             Next
@@ -88,6 +89,9 @@ Namespace TALMEBEX.Infrastructure.Interface
             Return Nothing
         End Function
 
+        ''' <summary>
+        ''' Runs before the view closes; a presenter releases what its view holds.
+        ''' </summary>
         Protected Overridable Sub PrepareToClose()
         End Sub
 

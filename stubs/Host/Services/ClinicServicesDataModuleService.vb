@@ -107,7 +107,7 @@ Namespace ShellServices
             SetFamily(family, forTransfer)
             _recent.RemoveAll(Function(r) r.BenefitFamilyId = family.ID)
             _recent.Insert(0, New RecentlyReadFamily With {.BenefitFamilyId = family.ID, .LocalAgencyId = family.LocalAgencyId, .ClinicId = family.ClinicId,
-                .DisplayValue = family.FFFamilyID & " " & family.EndorserFullNameExcludingMnemonics})
+                .DisplayValue = family.FFFamilyID & " - " & family.EndorserFullNameExcludingMnemonics})
             RaiseEvent Loaded(Me, System.EventArgs.Empty)
         End Sub
 
