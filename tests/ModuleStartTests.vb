@@ -55,4 +55,34 @@ Public Class ModuleStartTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A module a catalog may list.
+    ''' </summary>
+    Public Class CatalogTestModule
+        Inherits Microsoft.Practices.CompositeUI.ModuleInit
+    End Class
+
+    Private Shared Function LoadedModules(ByVal harness As ShellHarness, ByVal parameter As String) As String()
+        harness.SetParameter("System.FoodBenefitDeliveryMethod", parameter)
+        harness.Start()
+        IO.File.WriteAllText(IO.Path.Combine(Application.StartupPath, "CSEBTCatalog.xml"), "<Modules><Module AssemblyFile=""Tests.dll"" /></Modules>")
+        IO.File.WriteAllText(IO.Path.Combine(Application.StartupPath, "CSFICatalog.xml"), "<Modules><Module AssemblyFile=""Screens.dll"" /></Modules>")
+        harness.OpenClinicServices()
+        Assert.Single(harness.Shell.MainWorkspace.SmartParts)
+        Return harness.Shell.RootWorkItem.Services.Get(Of Microsoft.Practices.CompositeUI.Services.IModuleLoaderService)().LoadedModules.Select(Function(m) m.Assembly.ManifestModule.Name).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub TheDeliveryMethodChoosesTheSecondCatalog()
+        Using harness As New ShellHarness()
+            Assert.Equal(New String() {"TALMEBEXCSViewModule.dll", "Screens.dll", "Tests.dll"}, LoadedModules(harness, " ebt "))
+        End Using
+        Using harness As New ShellHarness()
+            Assert.Equal(New String() {"TALMEBEXCSViewModule.dll", "Screens.dll"}, LoadedModules(harness, "FI"))
+        End Using
+        Using harness As New ShellHarness()
+            Assert.Equal(New String() {"TALMEBEXCSViewModule.dll", "Screens.dll"}, LoadedModules(harness, ""))
+        End Using
+    End Sub
+
 End Class
