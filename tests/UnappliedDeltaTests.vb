@@ -11,7 +11,9 @@ Public Class UnappliedDeltaTests
         Using harness As New ShellHarness()
             harness.Start()
             Assert.Null(harness.OpenDeltas("XX").Form)
-            Assert.IsType(Of TALMEBEX.CSViewModule.Services.HandleCSError)(harness.OpenDeltas("CS").Handler)
+            harness.OpenClinicServices()
+            harness.FileItem("View/Upload Unapplied Deltas").PerformClick()
+            Assert.IsType(Of TALMEBEX.CSViewModule.Services.HandleCSError)(harness.Deltas.Handler)
             Assert.True(harness.Deltas.Form.Visible)
         End Using
     End Sub
