@@ -262,10 +262,10 @@ Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
         End Property
 
         ''' <summary>
-        ''' The latest infant interview recorded on or before the date.
+        ''' The latest interview, infant or child, recorded on or before the date.
         ''' </summary>
         Public Function GetLatestInterviewForInfant(ByVal theDate As Date) As InterviewEvaluation
-            Return InfantInterviews.Where(Function(i) i.RecordedDt.Date <= theDate.Date).OrderByDescending(Function(i) i.RecordedDt).FirstOrDefault()
+            Return InfantInterviews.Cast(Of InterviewEvaluation)().Concat(ChildInterviews).Where(Function(i) i.RecordedDt.Date <= theDate.Date).OrderByDescending(Function(i) i.RecordedDt).FirstOrDefault()
         End Function
 
         Public ReadOnly Property NextLatestChildInterview As InterviewEvaluation
