@@ -89,7 +89,7 @@ Namespace TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities
         Public Property Proxy As String
         Public Property AllParticipants As New ClientList(Of cParticipant)
         Public Property cSignatureImageList As New ClientList(Of cSignatureImage)
-        Public Property cSignatureImageDeletedList As New ClientList(Of cSignatureImage)
+        Public ReadOnly Property cSignatureImageDeletedList As New ClientList(Of cSignatureImage)
 
         Public ReadOnly Property OverAgeDeceasedExist As Boolean
             Get
