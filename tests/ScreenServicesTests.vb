@@ -76,7 +76,7 @@ End Class
 
 Partial Public Class ShellHarness
     ''' <summary>
-    ''' Starts the shell with the screen services' messages and parameters and opens a screen on a family.
+    ''' Starts the shell with the screen services' messages and templates and opens a screen on a family.
     ''' </summary>
     Public Function OpenScreen(ByVal family As Guid?) As ScreenPresenter
         Dim messages =
@@ -98,12 +98,6 @@ Partial Public Class ShellHarness
                 <Template Name="Appointment Letter" CSListingCd="ENGL"/><Template Name="Signed Statement" CSListingCd="FREN"/>
             </Templates>
         templates.Save(Path.Combine(DataPath, "templates.xml"))
-        Dim params =
-            <Parameters>
-                <Parameter Name="ClinicServices.HeadofHouseholdLabelToUse" CharacterValue="Head of Household"/>
-                <Parameter Name="ClinicServices.BreastfeedingPanel" CharacterValue="NO"/>
-            </Parameters>
-        Edit("parameters.xml", Sub(root) root.Add(params.Elements().Where(Function(p) Not root.Elements().Any(Function(e) e.@Name = p.@Name)).ToList()))
         Start()
         If family.HasValue Then DataModule.GetBenefitFamily(family.Value)
         Dim screen = Shell.RootWorkItem.Items.AddNew(Of ScreenPresenter)()
