@@ -1,6 +1,4 @@
 ' Stand-in for the clinic data module: the families of families.xml, the loaded family and its load/save/clear events.
-Imports System.ComponentModel
-Imports System.Reflection
 Imports System.Xml.Linq
 Imports Microsoft.Practices.CompositeUI.EventBroker
 Imports TALMEBEX.Infrastructure.Interface
@@ -124,35 +122,11 @@ Namespace ShellServices
             If BenefitFamily Is Nothing Then Return
             BenefitFamily.isNew = False
             BenefitFamily.CheckIfSaveNeeded = False
-            Dim element As XElement = ToElement(BenefitFamily)
+            Dim element As XElement = DataFolder.ToElement(BenefitFamily)
             _saved(BenefitFamily.ID) = element
             _families(BenefitFamily.ID) = element
             RaiseEvent Refreshed(Me, System.EventArgs.Empty)
         End Sub
-
-        ''' <summary>
-        ''' The reverse of DataFolder.Fill.
-        ''' </summary>
-        Private Shared Function ToElement(ByVal item As Object) As XElement
-            Dim type As Type = item.GetType()
-            Dim element As New XElement(type.Name)
-            For Each prop As PropertyInfo In type.GetProperties().Where(Function(p) p.CanWrite AndAlso p.CanRead)
-                Dim value As Object = prop.GetValue(item)
-                If value Is Nothing Then Continue For
-                If TypeOf value Is Byte() Then
-                    element.SetAttributeValue(prop.Name, Convert.ToBase64String(CType(value, Byte())))
-                ElseIf TypeOf value Is IList Then
-                    For Each child As Object In CType(value, IList)
-                        element.Add(ToElement(child))
-                    Next
-                ElseIf TypeDescriptor.GetConverter(value.GetType()).CanConvertFrom(GetType(String)) Then
-                    element.SetAttributeValue(prop.Name, TypeDescriptor.GetConverter(value.GetType()).ConvertToInvariantString(value))
-                Else
-                    element.Add(ToElement(value))
-                End If
-            Next
-            Return element
-        End Function
 
         ''' <summary>
         ''' The current participant's ID, name and birth date for the HIE server; blank when offline.

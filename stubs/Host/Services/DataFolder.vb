@@ -1,4 +1,4 @@
-' Stand-in for the shell's data store: reads the XML files of the shell's data folder into business entities.
+' Stand-in for the shell's data store: reads the XML files of the shell's data folder into business entities, and entities back into XML.
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Reflection
@@ -54,6 +54,30 @@ Namespace ShellServices
                 Next
             Next
             Return item
+        End Function
+
+        ''' <summary>
+        ''' The element Fill reads back: simple values as attributes, list items and other objects as child elements.
+        ''' </summary>
+        Public Shared Function ToElement(ByVal item As Object) As XElement
+            Dim type As Type = item.GetType()
+            Dim element As New XElement(type.Name)
+            For Each prop As PropertyInfo In type.GetProperties().Where(Function(p) p.CanWrite AndAlso p.CanRead)
+                Dim value As Object = prop.GetValue(item)
+                If value Is Nothing Then Continue For
+                If TypeOf value Is Byte() Then
+                    element.SetAttributeValue(prop.Name, System.Convert.ToBase64String(CType(value, Byte())))
+                ElseIf TypeOf value Is IList Then
+                    For Each child As Object In CType(value, IList)
+                        element.Add(ToElement(child))
+                    Next
+                ElseIf TypeDescriptor.GetConverter(value.GetType()).CanConvertFrom(GetType(String)) Then
+                    element.SetAttributeValue(prop.Name, TypeDescriptor.GetConverter(value.GetType()).ConvertToInvariantString(value))
+                Else
+                    element.Add(ToElement(value))
+                End If
+            Next
+            Return element
         End Function
 
         ''' <summary>
