@@ -26,46 +26,54 @@ Namespace Microsoft.Practices.CompositeUI.SmartParts
         Function Contains(smartPart As Object) As Boolean
     End Interface
 
+    ''' <summary>A workspace panel: keeps the smart parts it shows, in the order they were shown.</summary>
+    Public MustInherit Class WorkspacePanel
+        Inherits Panel
+        Implements IWorkspace
+
+        Protected ReadOnly Parts As New List(Of Object)
+
+        Public ReadOnly Property SmartParts As ReadOnlyCollection(Of Object) Implements IWorkspace.SmartParts
+            Get
+                Return Parts.AsReadOnly()
+            End Get
+        End Property
+
+        Public Overloads Function Contains(smartPart As Object) As Boolean Implements IWorkspace.Contains
+            Return Parts.Contains(smartPart)
+        End Function
+
+        Public MustOverride Overloads Sub Show(smartPart As Object) Implements IWorkspace.Show
+        Public MustOverride Sub Close(smartPart As Object) Implements IWorkspace.Close
+    End Class
+
 End Namespace
 
 Namespace Microsoft.Practices.CompositeUI.WinForms
 
     ''' <summary>Shows smart parts stacked like a deck of cards: the last shown is on top, filling the panel.</summary>
     Public Class DeckWorkspace
-        Inherits Panel
-        Implements IWorkspace
+        Inherits WorkspacePanel
 
-        Private ReadOnly _parts As New List(Of Object)
-
-        Public ReadOnly Property SmartParts As ReadOnlyCollection(Of Object) Implements IWorkspace.SmartParts
-            Get
-                Return _parts.AsReadOnly()
-            End Get
-        End Property
-
-        Public Overloads Function Contains(smartPart As Object) As Boolean Implements IWorkspace.Contains
-            Return _parts.Contains(smartPart)
-        End Function
-
-        Public Overloads Sub Show(smartPart As Object) Implements IWorkspace.Show
+        Public Overrides Sub Show(smartPart As Object)
             Dim control As Control = DirectCast(smartPart, Control)
             Dim form As Form = TryCast(control, Form)
             If form IsNot Nothing Then
                 form.TopLevel = False
                 form.FormBorderStyle = FormBorderStyle.None
             End If
-            _parts.Remove(smartPart)
-            _parts.Add(smartPart)
+            Parts.Remove(smartPart)
+            Parts.Add(smartPart)
             control.Dock = DockStyle.Fill
             If Not Controls.Contains(control) Then Controls.Add(control)
             control.Visible = True
             control.BringToFront()
         End Sub
 
-        Public Sub Close(smartPart As Object) Implements IWorkspace.Close
-            If Not _parts.Remove(smartPart) Then Return
+        Public Overrides Sub Close(smartPart As Object)
+            If Not Parts.Remove(smartPart) Then Return
             Controls.Remove(DirectCast(smartPart, Control))
-            If _parts.Count > 0 Then DirectCast(_parts(_parts.Count - 1), Control).BringToFront()
+            If Parts.Count > 0 Then DirectCast(Parts(Parts.Count - 1), Control).BringToFront()
         End Sub
     End Class
 
@@ -117,12 +125,10 @@ Namespace SCSFContrib.CompositeUI.WinForms.Workspaces
 
     ''' <summary>An outlook-style bar of group buttons; the active group's panel fills the space below its button.</summary>
     Public Class OutlookBarWorkspace
-        Inherits Panel
-        Implements IWorkspace
+        Inherits WorkspacePanel
 
         Private Const ButtonHeight As Integer = 28
         Private ReadOnly _groups As New List(Of OutlookBarGroup)
-        Private ReadOnly _parts As New List(Of Object)
         Private _active As OutlookBarGroup
 
         Public Sub New()
@@ -147,18 +153,8 @@ Namespace SCSFContrib.CompositeUI.WinForms.Workspaces
             End Get
         End Property
 
-        Public ReadOnly Property SmartParts As ReadOnlyCollection(Of Object) Implements IWorkspace.SmartParts
-            Get
-                Return _parts.AsReadOnly()
-            End Get
-        End Property
-
-        Public Overloads Function Contains(smartPart As Object) As Boolean Implements IWorkspace.Contains
-            Return _parts.Contains(smartPart)
-        End Function
-
         ''' <summary>A smart part giving an OutlookBarSmartPartInfo gets a group; any other goes into the active group's panel.</summary>
-        Public Overloads Sub Show(smartPart As Object) Implements IWorkspace.Show
+        Public Overrides Sub Show(smartPart As Object)
             Dim provider As ISmartPartInfoProvider = TryCast(smartPart, ISmartPartInfoProvider)
             Dim info As OutlookBarSmartPartInfo = Nothing
             If provider IsNot Nothing Then info = TryCast(provider.GetSmartPartInfo(GetType(OutlookBarSmartPartInfo)), OutlookBarSmartPartInfo)
@@ -177,12 +173,12 @@ Namespace SCSFContrib.CompositeUI.WinForms.Workspaces
                 control.BringToFront()
             End If
             control.Visible = True
-            If Not _parts.Contains(smartPart) Then _parts.Add(smartPart)
+            If Not Parts.Contains(smartPart) Then Parts.Add(smartPart)
             PerformLayout()
         End Sub
 
-        Public Sub Close(smartPart As Object) Implements IWorkspace.Close
-            If Not _parts.Remove(smartPart) Then Return
+        Public Overrides Sub Close(smartPart As Object)
+            If Not Parts.Remove(smartPart) Then Return
             Dim group As OutlookBarGroup = FindGroup(smartPart)
             If group IsNot Nothing Then
                 group.Panel.Controls.Remove(DirectCast(smartPart, Control))
