@@ -529,14 +529,14 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         Dim args As New EventArgs(Of String, Boolean)("nodeClinicServicesNewFamily", True)
         Me.OnChangingCSUIArea(Me, args)
         If args.Second Then
-            'clean up the menu items
-            Me.RemoveMenuItems()
-
             Dim ffid As Integer = Me.WorkItem.Services.Get(Of IForwardFacingIDService)(True).GetFamilyForwardFacingID
             If ffid <= 0 Then
                 MessageBox.Show("No Family IDs are available.", "New Family")
                 Exit Sub
             End If
+
+            'clean up the menu items
+            Me.RemoveMenuItems()
             ' Guid.Empty with a valid forward-facing ID starts a new family.
             RaiseEvent SendSearchResultID(Me, New EventArgs(Of Guid, Integer)(Guid.Empty, ffid))
 

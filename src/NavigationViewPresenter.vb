@@ -437,12 +437,7 @@ Public Event LoadBenefitFamilyAuditTrail As EventHandler(Of EventArgs(Of Guid, I
         ' the user's own permission.
         If _datamodule.BenefitFamily IsNot Nothing Then
             'get unit permissions
-            If _unitAccesses Is Nothing Then
-                ' Unit permissions are loaded on the first call that has a family, using that
-                ' family's agency and clinic. Later calls on this presenter reuse the dictionary
-                ' without reloading it.
-                _unitAccesses = securityService.GetUnitPermissions("CS", _datamodule.BenefitFamily.LocalAgencyId, _datamodule.BenefitFamily.ClinicId)
-            End If
+            _unitAccesses = securityService.GetUnitPermissions("CS", _datamodule.BenefitFamily.LocalAgencyId, _datamodule.BenefitFamily.ClinicId)
 
             'find permission for autorization node
             Dim unitAccess As IUnitAccess = Nothing

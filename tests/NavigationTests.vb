@@ -127,6 +127,8 @@ Public Class NavigationTests
             Assert.False(harness.Disabled("nodeClinicServicesFamilyIntakeFamily"))
             Assert.False(harness.Disabled("nodeClinicServicesAssessmentPregnancy"))
             Assert.False(harness.Disabled("nodeClinicServicesAssessmentBreastfeeding"))
+            harness.Publish("Set Family Search ID", New EventArgs(Of Guid, Integer)(ShellHarness.RiverFamily, 0))
+            Assert.True(harness.Disabled("nodeClinicServicesFamilyIntakeFamily"))
             harness.DataModule.ClearBenefitFamilyDataset()
             Assert.True(harness.Disabled("nodeClinicServicesAssessmentPregnancy"))
         End Using

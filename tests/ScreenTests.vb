@@ -237,6 +237,19 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub NewFamilyWithNoIDLeftKeepsTheScreen()
+        Using harness As New ShellHarness()
+            harness.Edit("families.xml", Sub(root) root.SetAttributeValue("LastFFFamilyID", "0"))
+            harness.Start()
+            harness.OpenFamily(1001)
+            Assert.Equal("No Family IDs are available.", ShellHarness.AnswerMessageBox(DialogResult.OK, Sub() harness.FileItem("New Family").PerformClick()))
+            Assert.Equal(New String() {"File", "Edit", "View", "Printout"}, harness.MainMenus())
+            Assert.NotNull(harness.Tool("Refresh"))
+            Assert.Equal(1001, harness.DataModule.BenefitFamily.FFFamilyID)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DocumentScanAndChangeMICRPrinterPublishTheirTopics()
         Using harness As New ShellHarness()
             harness.Start()
