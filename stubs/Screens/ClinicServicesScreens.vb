@@ -28,7 +28,7 @@ End Class
 
 ''' <summary>
 ''' Shows the simple search for its node and the family view for the family-area nodes and for a
-''' family opened from the tree, in the shell's "MainWorkspace".
+''' family the data module has just loaded, in the shell's "MainWorkspace".
 ''' </summary>
 Public Class ScreensController
     <ServiceDependency()> Public Property WorkItem As WorkItem
@@ -38,7 +38,7 @@ Public Class ScreensController
         Show(WorkItem.SmartParts.AddNew(Of SimpleSearch)())
     End Sub
 
-    <EventSubscription("Set Family Search ID", Thread:=ThreadOption.UserInterface)>
+    <EventSubscription("Get Family Search ID", Thread:=ThreadOption.UserInterface)>
     <EventSubscription("nodeClinicServicesActivityAdminHearing", Thread:=ThreadOption.UserInterface)>
     <EventSubscription("nodeClinicServicesActivityAppointmentHistory", Thread:=ThreadOption.UserInterface)>
     <EventSubscription("nodeClinicServicesActivityCustomerServiceLog", Thread:=ThreadOption.UserInterface)>
@@ -206,9 +206,11 @@ Public Class FamilyPresenter
     End Sub
 
     Public Overrides Function Save() As Boolean
+        UpdateViewData()
         Return SaveBenefitFamily()
     End Function
 
+    <EventSubscription("ShowOverAgeAndDeceased", Thread:=ThreadOption.UserInterface)>
     Protected Overrides Sub OnRefreshFamily()
         View.ShowFamily()
     End Sub

@@ -28,6 +28,7 @@ Public Class Program
     <STAThread()>
     Public Shared Sub Main(ByVal args As String())
         Application.EnableVisualStyles()
+        AddHandler Application.ThreadException, Sub(sender, e) MessageBox.Show(e.Exception.Message, "Clinic Services", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Dim data As String = If(args.Length > 0, args(0), Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data"))
         Application.Run(ShellForm.Start(data))
     End Sub
@@ -56,6 +57,10 @@ Public Class ShellForm
     Public Event BeforeCardActivities As EventHandler(Of EventArgs(Of Boolean))
     <EventPublication("ClinicChanged", PublicationScope.Global)>
     Public Event ClinicChanged As EventHandler(Of EventArgs(Of String))
+    <EventPublication("Close", PublicationScope.Global)>
+    Public Event CloseRequested As EventHandler(Of EventArgs(Of Boolean))
+
+    Private _screensStayed As Boolean
 
     ''' <summary>
     ''' Creates the shell on a data folder: its work item, services, workspaces and sites, then loads
@@ -126,11 +131,25 @@ Public Class ShellForm
     End Sub
 
     ''' <summary>
-    ''' The outlook bar's Clinic Services group asks for the pane; the shell opens it.
+    ''' Asks the open screens to close, as before a switch (each may ask to save); False when one stays open.
+    ''' </summary>
+    Private Function CloseScreens() As Boolean
+        Dim e As New EventArgs(Of Boolean)(True)
+        RaiseEvent CloseRequested(Me, e)
+        Return e.Data
+    End Function
+
+    <EventSubscription("PreRequestCS", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnPreRequestCS(ByVal sender As Object, ByVal e As System.EventArgs)
+        _screensStayed = Not CloseScreens()
+    End Sub
+
+    ''' <summary>
+    ''' The outlook bar's Clinic Services group asks for the pane; the shell opens it unless an open screen stayed.
     ''' </summary>
     <EventSubscription("RequestCS", Thread:=ThreadOption.UserInterface)>
     Public Sub OnRequestCS(ByVal sender As Object, ByVal e As System.EventArgs)
-        RaiseEvent LoadCS(Me, System.EventArgs.Empty)
+        If Not _screensStayed Then RaiseEvent LoadCS(Me, System.EventArgs.Empty)
     End Sub
 
     ''' <summary>
@@ -190,12 +209,14 @@ Public Class ShellForm
     End Sub
 
     ''' <summary>
-    ''' Takes the File menu items tagged with the given text away.
+    ''' Takes the File menu items tagged with the given text away, shortcuts and all.
     ''' </summary>
     <EventSubscription("FileMenuDelete", Thread:=ThreadOption.UserInterface)>
     Public Sub OnFileMenuDelete(ByVal sender As Object, ByVal e As EventArgs(Of String))
-        For Each item As ToolStripItem In FileMenu.DropDownItems.Cast(Of ToolStripItem)().Where(Function(i) e.Data.Equals(i.Tag)).ToList()
+        For Each item As ToolStripMenuItem In FileMenu.DropDownItems.OfType(Of ToolStripMenuItem)().Where(Function(i) e.Data.Equals(i.Tag)).ToList()
             FileMenu.DropDownItems.Remove(item)
+            ' Under Mono a removed item still answers its shortcut (even when disposed); without one it cannot.
+            item.ShortcutKeys = Keys.None
         Next
     End Sub
 
@@ -249,6 +270,22 @@ Public Class ShellForm
         If e.Data Then StatusLabel.Text = activity
     End Sub
 
+    ' The screens of these requests belong to other modules; the shell shows what was asked.
+    <EventSubscription("ShowSignatureHistory", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnShowSignatureHistory()
+        StatusLabel.Text = "Signature History"
+    End Sub
+
+    <EventSubscription("ShowDocumentScan", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnShowDocumentScan()
+        StatusLabel.Text = "Document Scan"
+    End Sub
+
+    <EventSubscription("ShowChangeMICRPrinter", Thread:=ThreadOption.UserInterface)>
+    Public Sub OnShowChangeMICRPrinter()
+        StatusLabel.Text = "Change MICR Printer"
+    End Sub
+
     <EventSubscription("ShowMessages", Thread:=ThreadOption.UserInterface)>
     Public Sub OnShowMessages(ByVal sender As Object, ByVal e As EventArgs(Of TALMEBEX.Infrastructure.Interface.BusinessEntities.ClientList(Of TALMEBEX.ErrorMessageController.Interface.BusinessEntities.cErrorMessage)))
         Messages.Items.Clear()
@@ -258,9 +295,10 @@ Public Class ShellForm
 #End Region
 
     ''' <summary>
-    ''' Moves the user to another clinic of clinics.xml and tells the modules.
+    ''' Moves the user to another clinic of clinics.xml, once the open screens have closed, and tells the modules.
     ''' </summary>
     Public Sub ChangeClinic(ByVal clinic As Clinic)
+        If Not CloseScreens() Then Return
         Login.ChangeClinic(clinic)
         Text = "Clinic Services - " & clinic.Name
         RaiseEvent ClinicChanged(Me, New EventArgs(Of String)("CS"))
