@@ -322,13 +322,13 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         End If
         If _currentIndex.Equals(0) Then
             y = footerYPos
-            graphic.DrawImage(HeaderImage, marginX, marginY, imageWidth, imageHeight)
+            If Not HeaderImage Is Nothing Then graphic.DrawImage(HeaderImage, marginX, marginY, imageWidth, imageHeight)
             graphic.DrawString("WIC Program-Farmers’ Market Nutrition Program Receipt", headerFont, Brushes.Black, CSng(marginX + imageWidth + 0.75), CSng(marginY + 0.3))
             y += 0.5
 
         Else
             y = footerYPos
-            graphic.DrawImage(HeaderImage, marginX, marginY, imageWidth, imageHeight)
+            If Not HeaderImage Is Nothing Then graphic.DrawImage(HeaderImage, marginX, marginY, imageWidth, imageHeight)
             graphic.DrawString("WIC Program-Farmers’ Market Nutrition Program Receipt", headerFont, Brushes.Black, CSng(marginX + imageWidth + 0.75), CSng(marginY + 0.3))
             y += 0.5
         End If
@@ -373,6 +373,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             result = dataModule.BenefitFamily.CurrentParticipants
             If (result.Count > 0) Then
 
+                Dim row As Integer = 0
                 For Each participant As ClinicServicesDataModule.Interface.BusinessEntities.cParticipant In result
                     If Not participant.CurrentFMCheckBook Is Nothing Then
                         If Not participant.CurrentFMCheckBook.FirstCheckNr Is Nothing Then
@@ -380,6 +381,9 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                                 If participant.CurrentFMCheckBook.InsertDt.Date = System.DateTime.Now.Date Then
                                     If participant.CurrentFMCheckBook.FirstCheckNr IsNot Nothing And participant.CurrentFMCheckBook.LastCheckNr IsNot Nothing Then
                                         If participant.cFMCheckBookList.Count > 0 Then
+                                            ' Rows printed on an earlier page are skipped.
+                                            row += 1
+                                            If row <= _printedRows Then Continue For
                                             y += font.GetHeight(e.Graphics)
                                             y += font.GetHeight(e.Graphics)
                                             ' y is in inches from the top of the page. Once the
@@ -388,15 +392,15 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                                             ' the method returns. Returning skips the
                                             ' certification and signature block, and
                                             ' HasMorePages makes the printer call PrintPage
-                                            ' again.
+                                            ' again for the rows still to print.
                                             If y > 9.02718 Then
                                                 NewPage = True
                                                 e.HasMorePages = True
                                                 nPageNo += 1
                                                 If NewPage Then
                                                     graphic.DrawString("Page " & (_currentIndex + 1).ToString & " of " & GetTotalPages(result), font, Brushes.Black, CSng(marginX + 5.5), CSng(footerY))
-                                                    graphic.DrawImage(HeaderImage, marginX, marginY, imageWidth, imageHeight)
-                                                    graphic.DrawImage(FooterImage, footerX, signyPos, headerFooterwidth, headerFooterHeight)
+                                                    If Not HeaderImage Is Nothing Then graphic.DrawImage(HeaderImage, marginX, marginY, imageWidth, imageHeight)
+                                                    If Not FooterImage Is Nothing Then graphic.DrawImage(FooterImage, footerX, signyPos, headerFooterwidth, headerFooterHeight)
                                                     _currentIndex += 1
                                                     Return
                                                 End If
@@ -406,6 +410,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                                             End If
                                             graphic.DrawString(participant.FullNameFirstNameFirst.ToString, font, Brushes.Black, marginX, y)
                                             graphic.DrawString(participant.CurrentFMCheckBook.FirstCheckNr.Value.ToString & "-" & participant.CurrentFMCheckBook.LastCheckNr.Value.ToString, font, Brushes.Black, marginX + 2.5, y)
+                                            _printedRows += 1
                                         End If
                                     End If
                                 End If
@@ -440,7 +445,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                                  font, Brushes.Black, CSng(marginX + 5.5), y)
 
         End If
-        graphic.DrawImage(FooterImage, footerX, signyPos, headerFooterwidth, headerFooterHeight)
+        If Not FooterImage Is Nothing Then graphic.DrawImage(FooterImage, footerX, signyPos, headerFooterwidth, headerFooterHeight)
         graphic.DrawString("Page " & (_currentIndex + 1).ToString & " of " & GetTotalPages(result), font, Brushes.Black, CSng(marginX + 5.5), CSng(footerY))
         graphic = Nothing
     End Sub
@@ -491,6 +496,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     ''' </summary>
     Private Sub PrintDocument_BeginPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles _printDocument.BeginPrint
         _curr = 0
+        _printedRows = 0
         NewPage = True
     End Sub
     ''' <summary>

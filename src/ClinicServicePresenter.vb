@@ -139,6 +139,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     Dim NewPage As Boolean
     Dim nPageNo As Short
     Dim _currentIndex As Integer = 0
+    Dim _printedRows As Integer
 
     Protected ReadOnly Property ViewForm() As System.Windows.Forms.Form
         Get

@@ -52,6 +52,28 @@ Public Class ScreenPresenter
         Return DetermineCertificationFor11MonthOld(Date.Today, True, False, participant)
     End Function
 
+    ''' <summary>
+    ''' Prints the FMNP receipt from its menu item, as a printer takes it, onto a page-size bitmap;
+    ''' the number of pages printed (at most 10).
+    ''' </summary>
+    Public Function PrintReceiptPages() As Integer
+        ShellHarness.AnswerMessageBox(DialogResult.OK, Sub() PrintMenu(0).PerformClick())
+        Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+        Dim document = GetType(ClinicServicePresenter(Of Form)).GetProperty("_printDocument", flags).GetValue(Me)
+        Dim raise = Sub(name As String, e As System.EventArgs) GetType(Printing.PrintDocument).GetMethod(name, flags).Invoke(document, {e})
+        raise("OnBeginPrint", New Printing.PrintEventArgs())
+        Dim pages As Integer
+        Using page As New Bitmap(850, 1100), graphic As Graphics = Graphics.FromImage(page)
+            Dim e As Printing.PrintPageEventArgs
+            Do
+                e = New Printing.PrintPageEventArgs(graphic, New Rectangle(65, 75, 725, 950), New Rectangle(0, 0, 850, 1100), Nothing)
+                raise("OnPrintPage", e)
+                pages += 1
+            Loop While e.HasMorePages AndAlso pages < 10
+        End Using
+        Return pages
+    End Function
+
     Public Function Certify(ByVal age As Integer, ParamArray interviews As InterviewEvaluation()) As Boolean
         Return DetermineCertificationFor11MonthOld(Date.Today, False, False, Child(age, interviews))
     End Function
@@ -178,8 +200,13 @@ Public Class ScreenServicesTests
             Assert.Equal(New Size(75, 75), screen.HeaderImage.Size)
             Assert.Equal(New Size(200, 50), screen.FooterImage.Size)
             Dim rows = Function(count As Integer, inserted As Date) New ClientList(Of cParticipant)(Enumerable.Range(0, count).Select(
-                Function(i) New cParticipant With {.cFMCheckBookList = New ClientList(Of FMCheckBook) From {New FMCheckBook With {.FirstCheckNr = 1, .LastCheckNr = 5, .InsertDt = inserted}}}))
+                Function(i) New cParticipant With {.FullNameFirstNameFirst = "Child " & i, .cFMCheckBookList = New ClientList(Of FMCheckBook) From {New FMCheckBook With {.FirstCheckNr = 1, .LastCheckNr = 5, .InsertDt = inserted}}}))
             Assert.Equal({1, 1, 2, 1}, {rows(0, Date.Today), rows(32, Date.Today), rows(33, Date.Today), rows(40, Date.Today.AddDays(-1))}.Select(Function(r) CInt(screen.GetTotalPages(r))))
+            ' Rows that overflow a page go on the next one, and the receipt prints without its images too.
+            h.DataModule.BenefitFamily.AllParticipants.AddRange(rows(40, Date.Today))
+            Assert.InRange(screen.PrintReceiptPages(), 2, 9)
+            h.Edit("outputimages.xml", Sub(root) root.RemoveNodes())
+            Assert.InRange(screen.PrintReceiptPages(), 2, 9)
         End Using
     End Sub
 
