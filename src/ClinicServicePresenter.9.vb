@@ -136,9 +136,9 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 
         'If you use the existing value, make sure that the value is for the particular interview. 
         'Don't use the existing value just because it has the value M-062265
-        If participant.ChildCertificationIn.HasValue AndAlso participant.ChildCertificationDt.HasValue Then
-            ' When both stored fields are set, the stored answer is returned for any theDate
-            ' and withPrompt, and no question is asked. Cancel never fills them, so a
+        If participant.ChildCertificationIn.HasValue AndAlso participant.ChildCertificationDt.HasValue AndAlso participant.ChildCertificationDt.Value.Date = theDate.Date Then
+            ' When both stored fields are set for theDate, the stored answer is returned for
+            ' any withPrompt, and no question is asked. Cancel never fills them, so a
             ' cancelled question is asked again on the next call.
             result = participant.ChildCertificationIn.Value
             Return result

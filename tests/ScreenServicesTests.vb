@@ -48,8 +48,8 @@ Public Class ScreenPresenter
         OnRRSignatureCapture(Me, System.EventArgs.Empty)
     End Sub
 
-    Public Function CertifyWithPrompt(ByVal participant As cParticipant) As Boolean
-        Return DetermineCertificationFor11MonthOld(Date.Today, True, False, participant)
+    Public Function CertifyWithPrompt(ByVal participant As cParticipant, ByVal theDate As Date) As Boolean
+        Return DetermineCertificationFor11MonthOld(theDate, True, False, participant)
     End Function
 
     ''' <summary>
@@ -299,11 +299,13 @@ Public Class ScreenServicesTests
             Dim screen = h.OpenScreen(Nothing)
             Dim infant = screen.Child(11, {New cInterviewInfant With {.BFActionCd = "BRST", .RecordedDt = Date.Today.AddDays(-3)}})
             Dim result As Boolean
-            Assert.Equal("Is this Interview a child certification?", ShellHarness.AnswerMessageBox(DialogResult.Yes, Sub() result = screen.CertifyWithPrompt(infant)))
+            Assert.Equal("Is this Interview a child certification?", ShellHarness.AnswerMessageBox(DialogResult.Yes, Sub() result = screen.CertifyWithPrompt(infant, Date.Today)))
             Assert.True(result)
             Assert.True(infant.ChildCertificationIn)
-            Assert.Equal("", ShellHarness.AnswerMessageBox(DialogResult.No, Sub() result = screen.CertifyWithPrompt(infant)))
+            Assert.Equal("", ShellHarness.AnswerMessageBox(DialogResult.No, Sub() result = screen.CertifyWithPrompt(infant, Date.Today)))
             Assert.True(result)
+            Assert.Equal("Is this Interview a child certification?", ShellHarness.AnswerMessageBox(DialogResult.No, Sub() result = screen.CertifyWithPrompt(infant, Date.Today.AddDays(1))))
+            Assert.False(result)
         End Using
     End Sub
 
