@@ -280,7 +280,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                     activeParticipants.Where(Function(ap)
                                                  ' Matching is by exact FullNameFirstNameFirst, the
                                                  ' same form CaptureSignature put into the pad text.
-                                                 Return displayTextArray.Contains(ap.FullNameFirstNameFirst)
+                                                 Return displayTextArray IsNot Nothing AndAlso displayTextArray.Contains(ap.FullNameFirstNameFirst)
                                              End Function
                     ).Select(Function(part)
                                  Return part

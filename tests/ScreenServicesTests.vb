@@ -226,6 +226,15 @@ Public Class ScreenServicesTests
             h.DataModule.GetBenefitFamily(ShellHarness.NorthFamily)
             Assert.All(h.DataModule.BenefitFamily.AllParticipants, Sub(p) Assert.Equal(signature.ID, p.LatestCertification.SI_ID))
         End Using
+        ' A pad text that no known prompt begins with names no participant, and the signature is still saved.
+        Using h As New ShellHarness()
+            h.Edit("prompts.xml", Sub(root) root.Add(<Prompt ID="5e000000-0000-0000-0000-000000000003" SignatureType="RTS" LanguageCd="FREN" DisplayText="Lu et compris. Signe pour : {0}"/>))
+            Dim screen = h.OpenScreen(ShellHarness.NorthFamily)
+            h.DataModule.BenefitFamily.OutputLanguageCd = "FREN"
+            screen.Capture()
+            h.DataModule.GetBenefitFamily(ShellHarness.NorthFamily)
+            Assert.Contains("Lu et compris. Signe pour : Maria Lopez, Leo Lopez", h.DataModule.BenefitFamily.cSignatureImageList.Select(Function(s) s.UserText))
+        End Using
     End Sub
 
     <Fact>
