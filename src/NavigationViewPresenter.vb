@@ -368,9 +368,9 @@ Public Event LoadBenefitFamilyAuditTrail As EventHandler(Of EventArgs(Of Guid, I
 
         RaiseEvent CloseYourView(Me, eventCloseViewArgs)
 
-        ' A family that is already loaded is used as is; only when none is loaded is the family
-        ' fetched for transfer.
-        If (_datamodule.BenefitFamily Is Nothing) Then
+        ' The family is fetched for transfer unless it is the one already loaded, which is used
+        ' as is.
+        If (_datamodule.BenefitFamily Is Nothing) OrElse _datamodule.BenefitFamily.ID <> e.Data Then
             _datamodule.GetBenefitFamilyToTransfer(e.Data)
         End If
 

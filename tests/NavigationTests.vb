@@ -185,6 +185,8 @@ Public Class NavigationTests
             harness.OpenClinicServices()
             harness.Publish("Set Transfer Family Search ID", New EventArgs(Of Guid)(Guid.NewGuid()))
             Assert.DoesNotContain("nodeClinicServicesActivityTransferFamily", harness.Topics)
+            ' Another family loaded is not the one asked for.
+            harness.DataModule.GetBenefitFamily(ShellHarness.NorthFamily)
             harness.Publish("Set Transfer Family Search ID", New EventArgs(Of Guid)(ShellHarness.RiverFamily))
             Assert.True(harness.DataModule.HasAccessOnlyToTransferFamily)
             Assert.Contains("nodeClinicServicesActivityTransferFamily", harness.Topics)
