@@ -61,7 +61,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                 Dim login As Guid = loginService.GetUserApplicationSetting().LAID
                 Dim value As Guid = loginService.GetUserApplicationSetting().ClinicID
                 unitAccess = Me.GetAccess("IN Family", login, value)
-                If unitAccess.UpdateLevel <> Infrastructure.Interface.Level.None Then
+                If unitAccess IsNot Nothing AndAlso unitAccess.UpdateLevel <> Infrastructure.Interface.Level.None Then
                     flag = True
                     Dim result = MessageBox.Show("You do not have an update permission to this family, would you like to perform a transfer?", "Question", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
@@ -220,7 +220,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         Dim bStatus As Boolean = False
         If (FFClinicId.HasValue) AndAlso (FFLocalAgencyId.HasValue) Then
             iuacess = GetAccess("AC Transfer Family", New Nullable(Of Short)(CShort(FFLocalAgencyId.Value)), New Nullable(Of Integer)(FFClinicId.Value))
-            bStatus = iuacess.CanAccess
+            bStatus = iuacess IsNot Nothing AndAlso iuacess.CanAccess
         End If
         Return bStatus
     End Function
