@@ -22,7 +22,7 @@ Partial Class NavigationView
    'Do not modify it using the code editor.
    <System.Diagnostics.DebuggerStepThrough()> _
    Private Sub InitializeComponent()
-      Me.extMine = New TALMEBEX.Infrastructure.Control.WICExtender()
+      Me.extCSMenu = New TALMEBEX.Infrastructure.Control.WICExtender()
       Me.tvwCSMenu = New System.Windows.Forms.TreeView()
       Me.SuspendLayout()
       '
@@ -45,6 +45,6 @@ Partial Class NavigationView
 
    End Sub
    Friend WithEvents tvwCSMenu As System.Windows.Forms.TreeView
-   Friend WithEvents extMine As TALMEBEX.Infrastructure.Control.WICExtender
+   Friend WithEvents extCSMenu As TALMEBEX.Infrastructure.Control.WICExtender
 
 End Class

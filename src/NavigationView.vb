@@ -106,7 +106,7 @@ Partial Public Class NavigationView
                 e.Cancel = True
 
                 ' Don't allow users to select a node with No Access
-            Case extMine.GetNoAccess(e.Node) OrElse extMine.GetDisabled(e.Node)
+            Case extCSMenu.GetNoAccess(e.Node) OrElse extCSMenu.GetDisabled(e.Node)
 
                 e.Cancel = True
 
@@ -227,7 +227,7 @@ Partial Public Class NavigationView
             ' New Family needs update access to the unit. The general pass only checked read
             ' access.
             hasAccess = Me._presenter.GetUpdateAccessToUnit("IN Family")
-            Me._extMine.SetNoAccess(theNode, Not hasAccess)
+            Me.extCSMenu.SetNoAccess(theNode, Not hasAccess)
 
         End If
 
@@ -236,11 +236,11 @@ Partial Public Class NavigationView
         If theNode IsNot Nothing Then
 
             hasAccess = Me._presenter.GetAccessToUnit("IN Family")
-            Me._extMine.SetNoAccess(theNode, Not hasAccess)
+            Me.extCSMenu.SetNoAccess(theNode, Not hasAccess)
             ' Activity takes the Transfer Family result, replacing the OR of its children computed
             ' in the general pass.
             If theNode.Parent IsNot Nothing Then
-                Me._extMine.SetNoAccess(theNode.Parent, Not hasAccess)
+                Me.extCSMenu.SetNoAccess(theNode.Parent, Not hasAccess)
             End If
         End If
 
@@ -248,12 +248,12 @@ Partial Public Class NavigationView
         theNode = GetNode(Me.tvwCSMenu.Nodes, "Search")
         ' Search, Simple and Advanced have no Tag, so the general pass marks them No Access. They
         ' are always reopened here.
-        Me.extMine.SetNoAccess(theNode, False)
+        Me.extCSMenu.SetNoAccess(theNode, False)
 
         theNode = GetNode(Me.tvwCSMenu.Nodes, "Simple")
-        Me.extMine.SetNoAccess(theNode, False)
+        Me.extCSMenu.SetNoAccess(theNode, False)
         theNode = GetNode(Me.tvwCSMenu.Nodes, "Advanced")
-        Me.extMine.SetNoAccess(theNode, False)
+        Me.extCSMenu.SetNoAccess(theNode, False)
 
         ' Investigator Family and Waiting List have no Tag, so they are gated only by execute
         ' access to their search units.
@@ -261,7 +261,7 @@ Partial Public Class NavigationView
         Dim investigatorSearchHasAccess As Boolean = False
         If theNode IsNot Nothing Then
             investigatorSearchHasAccess = Me._presenter.GetExecuteAccessToUnit("SR Investigator Family Search")
-            Me._extMine.SetNoAccess(theNode, Not investigatorSearchHasAccess)
+            Me.extCSMenu.SetNoAccess(theNode, Not investigatorSearchHasAccess)
         End If
 
         Dim waitingListhasAccess As Boolean = False
@@ -269,7 +269,7 @@ Partial Public Class NavigationView
         theNode = GetNode(Me.tvwCSMenu.Nodes, "Waiting List")
         If theNode IsNot Nothing Then
             waitingListhasAccess = Me._presenter.GetExecuteAccessToUnit("SR Waiting List Search")
-            Me._extMine.SetNoAccess(theNode, Not waitingListhasAccess)
+            Me.extCSMenu.SetNoAccess(theNode, Not waitingListhasAccess)
         End If
 
         '--- BF PC Assignment menu ---'
@@ -278,7 +278,7 @@ Partial Public Class NavigationView
 
         If Not theNode Is Nothing Then
             bfpcAssignmentSearchHasAccess = Me._presenter.GetExecuteAccessToUnit("SR BF PC Assignment")
-            Me._extMine.SetNoAccess(theNode, Not bfpcAssignmentSearchHasAccess)
+            Me.extCSMenu.SetNoAccess(theNode, Not bfpcAssignmentSearchHasAccess)
         End If
 
         '--- BF PC Caseload menu ---'
@@ -286,7 +286,7 @@ Partial Public Class NavigationView
         Dim bfpcCaseloadHasAccess As Boolean = False
         If Not theNode Is Nothing Then
             bfpcCaseloadHasAccess = Me._presenter.GetExecuteAccessToUnit("SR BF PC Caseload Search")
-            Me._extMine.SetNoAccess(theNode, Not bfpcCaseloadHasAccess)
+            Me.extCSMenu.SetNoAccess(theNode, Not bfpcCaseloadHasAccess)
         End If
 
         '--- Benefits Available List ---
@@ -294,7 +294,7 @@ Partial Public Class NavigationView
         Dim benefitsAvailableListHasAccess As Boolean = False
         If Not theNode Is Nothing Then
             benefitsAvailableListHasAccess = Me._presenter.GetExecuteAccessToUnit("SR Benefits Available List")
-            Me._extMine.SetNoAccess(theNode, Not benefitsAvailableListHasAccess)
+            Me.extCSMenu.SetNoAccess(theNode, Not benefitsAvailableListHasAccess)
         End If
 
     End Sub
@@ -329,18 +329,18 @@ Partial Public Class NavigationView
         If node.Tag IsNot Nothing AndAlso _
         node.Tag.ToString() = "AC Retrieve Participant" Then
 
-            Dim lnode As TreeNode = GetNode(Me.tvwCSMenu.Nodes, "Retrieve Participant")
+            Dim retrieveParticipantNode As TreeNode = GetNode(Me.tvwCSMenu.Nodes, "Retrieve Participant")
 
-            If lnode IsNot Nothing Then
+            If retrieveParticipantNode IsNot Nothing Then
 
                 hasAccess = Me._presenter.GetAccessToUnit("IN Family")
-                Me._extMine.SetNoAccess(lnode, Not hasAccess)
+                Me.extCSMenu.SetNoAccess(retrieveParticipantNode, Not hasAccess)
 
             End If
 
         Else
 
-            extMine.SetNoAccess(node, Not hasAccess)
+            extCSMenu.SetNoAccess(node, Not hasAccess)
 
         End If
 
@@ -394,11 +394,11 @@ Partial Public Class NavigationView
 
         node.BackColor = Color.White
 
-        For Each anode As TreeNode In node.Nodes
+        For Each childNode As TreeNode In node.Nodes
 
-            anode.BackColor = Color.White
+            childNode.BackColor = Color.White
 
-            ClearBackColor(anode)
+            ClearBackColor(childNode)
 
         Next
 
@@ -428,8 +428,8 @@ Partial Public Class NavigationView
 
       ' The node and its Activity parent are opened regardless of the user's access, so the
       ' selection shows as reachable.
-      Me.extMine.SetNoAccess(tvwCSMenu.SelectedNode, False)
-      Me.extMine.SetNoAccess(tvwCSMenu.SelectedNode.Parent, False)
+      Me.extCSMenu.SetNoAccess(tvwCSMenu.SelectedNode, False)
+      Me.extCSMenu.SetNoAccess(tvwCSMenu.SelectedNode.Parent, False)
 
         AddHandler tvwCSMenu.BeforeSelect, _
                 New TreeViewCancelEventHandler(AddressOf tvwCSMenu_BeforeSelect)
@@ -551,14 +551,14 @@ Partial Public Class NavigationView
                         ByVal foodBenefitDeliveryMethod As String) Implements INavigationView.BuildMenu
       ' Build the treeview this way. Each method adds children to the parent node and to the treeview.
 
-      Dim EBTOnly As Boolean
+      Dim ebtOnly As Boolean
 
-        ' Any value other than FI or EBT leaves EBTOnly False and builds the paper Foods menu. A
+        ' Any value other than FI or EBT leaves ebtOnly False and builds the paper Foods menu. A
         ' Nothing argument throws on Trim.
         If foodBenefitDeliveryMethod.Trim().ToUpper() = "FI" Then
-            EBTOnly = False
+            ebtOnly = False
         ElseIf foodBenefitDeliveryMethod.Trim().ToUpper() = "EBT" Then
-            EBTOnly = True
+            ebtOnly = True
         End If
 
         Me.BuildSearchMenu()
@@ -567,7 +567,7 @@ Partial Public Class NavigationView
 
         ' The Benefits Available List is added only for EBT when the presenter's EBT delivery
         ' method is not Online (compared case-insensitively).
-        If ((EBTOnly) AndAlso (Me._presenter.EBTDeliveryMethod.ToUpper() <> "Online".ToUpper())) Then
+        If ((ebtOnly) AndAlso (Me._presenter.EBTDeliveryMethod.ToUpper() <> "Online".ToUpper())) Then
             Me.BuildBenefitsAvailableListMenu()
         End If
 
@@ -579,7 +579,7 @@ Partial Public Class NavigationView
 
         Me.BuildEducationAndCareMenu()
 
-        If EBTOnly Then
+        If ebtOnly Then
 
             Me.BuildFoodsEBTOnlyMenu(useFarmersMarket)
 
@@ -604,9 +604,9 @@ Partial Public Class NavigationView
             If theNode.Name <> _topSearchNodeName AndAlso _
                 theNode.Name <> "nodeClinicServicesNewFamily" AndAlso _
                 theNode.Name <> "nodeClinicServicesBenefitsAvailableList" Then
-                Me.extMine.SetDisabled(theNode, True)
+                Me.extCSMenu.SetDisabled(theNode, True)
                 For Each thechildnode As TreeNode In theNode.Nodes
-                    Me.extMine.SetDisabled(thechildnode, True)
+                    Me.extCSMenu.SetDisabled(thechildnode, True)
                 Next
             End If
 
@@ -629,7 +629,7 @@ Partial Public Class NavigationView
             If theNode.Name <> _topSearchNodeName AndAlso _
                 theNode.Name <> "nodeClinicServicesNewFamily" Then
 
-                Me.extMine.SetDisabled(theNode, False)
+                Me.extCSMenu.SetDisabled(theNode, False)
                 For Each thechildnode As TreeNode In theNode.Nodes
 
                     hasAccess = Me._presenter.GetAccessToNode(thechildnode.Tag.ToString())
@@ -642,15 +642,15 @@ Partial Public Class NavigationView
 
                             ' These nodes are enabled only when the flag allows it and the user
                             ' has access.
-                            Me.extMine.SetDisabled(thechildnode, Not enablePregnancyRelatedNodes OrElse Not hasAccess)
+                            Me.extCSMenu.SetDisabled(thechildnode, Not enablePregnancyRelatedNodes OrElse Not hasAccess)
 
                         Case "nodeClinicServicesAssessmentBreastfeeding"
 
-                            Me.extMine.SetDisabled(thechildnode, Not enableFeedingNode OrElse Not hasAccess)
+                            Me.extCSMenu.SetDisabled(thechildnode, Not enableFeedingNode OrElse Not hasAccess)
 
                         Case Else
 
-                            Me.extMine.SetDisabled(thechildnode, Not hasAccess)
+                            Me.extCSMenu.SetDisabled(thechildnode, Not hasAccess)
 
                     End Select
 
@@ -1108,28 +1108,28 @@ Partial Public Class NavigationView
         Dim useFarmersMarket As String = Me._presenter.StateUseFarmersMarket
         Dim useEmergencyPreparedness As String = Me._presenter.StateEmergencyPreparedness
         Dim useVoterRegistration As String = Me._presenter.StateUseVoterRegistration
-        Dim theFarmersMarketNode As TreeNode = Nothing
+        Dim theOptionalNode As TreeNode = Nothing
 
         nodeFoods = GetNode(Me.tvwCSMenu.Nodes, "Foods")
 
         nodeFamilyIntake = GetNode(Me.tvwCSMenu.Nodes, "Family/Intake")
 
-        theFarmersMarketNode = GetNode(Me.tvwCSMenu.Nodes, "FMNP")
+        theOptionalNode = GetNode(Me.tvwCSMenu.Nodes, "FMNP")
 
         ' A blank setting counts the same as NO: the node is removed if present. Any other value
         ' adds it only if missing, so repeated calls never duplicate it.
         If String.IsNullOrWhiteSpace(useFarmersMarket) OrElse _
             useFarmersMarket.IsEqual("NO") Then
 
-            If theFarmersMarketNode IsNot Nothing Then
+            If theOptionalNode IsNot Nothing Then
 
-                theFarmersMarketNode.Remove()
+                theOptionalNode.Remove()
 
             End If
 
         Else
 
-            If (theFarmersMarketNode Is Nothing) Then
+            If (theOptionalNode Is Nothing) Then
 
                 theNode = New TreeNode
                 theNode.Text = "FMNP"
@@ -1140,11 +1140,11 @@ Partial Public Class NavigationView
                     ' In the paper menu, Manual FIs is removed before FMNP is appended. The block
                     ' below then re-appends Manual FIs, which keeps FMNP ahead of Manual FIs as
                     ' BuildFoodsPaperOnlyMenu orders them.
-                    theFarmersMarketNode = GetNode(Me.tvwCSMenu.Nodes, "Manual FIs")
+                    theOptionalNode = GetNode(Me.tvwCSMenu.Nodes, "Manual FIs")
 
-                    If theFarmersMarketNode IsNot Nothing Then
+                    If theOptionalNode IsNot Nothing Then
 
-                        theFarmersMarketNode.Remove()
+                        theOptionalNode.Remove()
 
                     End If
 
@@ -1162,19 +1162,19 @@ Partial Public Class NavigationView
         ' Manual FIs belongs only to the paper Foods menu, so EBT skips this block.
         If Not (Me._presenter.FoodBenefitDeliveryMethod.Trim().ToUpper() = "EBT") Then
 
-            theFarmersMarketNode = GetNode(Me.tvwCSMenu.Nodes, "Manual FIs")
+            theOptionalNode = GetNode(Me.tvwCSMenu.Nodes, "Manual FIs")
             If String.IsNullOrWhiteSpace(useEmergencyPreparedness) OrElse _
                 useEmergencyPreparedness.IsEqual("NO") Then
 
-                If theFarmersMarketNode IsNot Nothing Then
+                If theOptionalNode IsNot Nothing Then
 
-                    theFarmersMarketNode.Remove()
+                    theOptionalNode.Remove()
 
                 End If
 
             Else
 
-                If (theFarmersMarketNode Is Nothing) Then
+                If (theOptionalNode Is Nothing) Then
 
                     theNode = New TreeNode
                     theNode.Text = "Manual FIs"
@@ -1190,21 +1190,21 @@ Partial Public Class NavigationView
 
         ' The same variable is reused for each optional node in turn. Here it holds Voter
         ' Registration.
-        theFarmersMarketNode = GetNode(Me.tvwCSMenu.Nodes, "Voter Registration")
+        theOptionalNode = GetNode(Me.tvwCSMenu.Nodes, "Voter Registration")
 
         If String.IsNullOrWhiteSpace(useVoterRegistration) OrElse _
             useVoterRegistration.IsEqual("NO") Then
 
-            If theFarmersMarketNode IsNot Nothing Then
+            If theOptionalNode IsNot Nothing Then
 
-                theFarmersMarketNode.Remove()
+                theOptionalNode.Remove()
 
             End If
             ' Returns only on the removal path. Both paths end the method anyway.
             Return
         Else
 
-            If (theFarmersMarketNode Is Nothing) Then
+            If (theOptionalNode Is Nothing) Then
 
                 theNode = New TreeNode
                 theNode.Text = "Voter Registration"

@@ -102,7 +102,7 @@ Partial Public Class ShellHarness
 
     Private ReadOnly Property Extender As WICExtender
         Get
-            Return CType(GetType(NavigationView).GetProperty("extMine", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Navigation), WICExtender)
+            Return CType(GetType(NavigationView).GetProperty("extCSMenu", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Navigation), WICExtender)
         End Get
     End Property
 
