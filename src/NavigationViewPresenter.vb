@@ -69,29 +69,25 @@ Public Class NavigationViewPresenter
         Get
             ' This reads the parameter through the WorkItem on every access rather than through
             ' the injected _systemParameterService.
-            Dim returnValue As String = WorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter(STATE_USE_FARMERS_MARKET).CharacterValue
-            Return returnValue
+            Return WorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter(STATE_USE_FARMERS_MARKET).CharacterValue
         End Get
     End Property
 
     Friend ReadOnly Property StateEmergencyPreparedness() As String
         Get
-            Dim returnValue As String = WorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter(STATE_EMERGENCY_PREPAREDNESS).CharacterValue
-            Return returnValue
+            Return WorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter(STATE_EMERGENCY_PREPAREDNESS).CharacterValue
         End Get
     End Property
 
     Friend ReadOnly Property StateUseVoterRegistration() As String
         Get
-            Dim returnValue As String = WorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter(STATE_USE_VOTER_REGISTRATION).CharacterValue
-            Return returnValue
+            Return WorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter(STATE_USE_VOTER_REGISTRATION).CharacterValue
         End Get
     End Property
 
     Friend ReadOnly Property FoodBenefitDeliveryMethod() As String
         Get
-            Dim returnValue As String = WorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter(FOOD_BENEFIT_DELIVERY_METHOD).CharacterValue
-            Return returnValue
+            Return WorkItem.Services.Get(Of ISystemParameterService)().GetSystemParameter(FOOD_BENEFIT_DELIVERY_METHOD).CharacterValue
         End Get
     End Property
 
@@ -308,15 +304,12 @@ Public Event LoadBenefitFamilyAuditTrail As EventHandler(Of EventArgs(Of Guid, I
 
     <EventSubscription("Set Family Search ID", Thread:=ThreadOption.UserInterface)> _
     Public Sub OnShowFamily(ByVal sender As Object, ByVal e As EventArgs(Of Guid, Integer))
-        ' One argument instance is created and passed to CloseYourView.
-        Dim eventCloseViewArgs = New EventArgs(Of Boolean)(True)
-
         'lock the mouse
         LockMouse()
 
         ' Open views are closed before the family search ID is published, so no view still shows
         ' the previous family when the new one arrives.
-        RaiseEvent CloseYourView(Me, eventCloseViewArgs)
+        RaiseEvent CloseYourView(Me, New EventArgs(Of Boolean)(True))
 
         RaiseEvent LoadSetBenefitFamilySearch(Me, e)
 
@@ -335,12 +328,10 @@ Public Event LoadBenefitFamilyAuditTrail As EventHandler(Of EventArgs(Of Guid, I
 
     <EventSubscription("Load Family To AuditTrail", Thread:=ThreadOption.UserInterface)> _
     Public Sub OnLoadFamilyToAuditTrail(ByVal sender As Object, ByVal e As EventArgs(Of Guid, Long))
-        Dim eventCloseViewArgs = New EventArgs(Of Boolean)(True)
-
         'lock the mouse
         LockMouse()
 
-        RaiseEvent CloseYourView(Me, eventCloseViewArgs)
+        RaiseEvent CloseYourView(Me, New EventArgs(Of Boolean)(True))
 
         ' The family is loaded synchronously before the audit trail screen is requested, so that
         ' screen opens on this family.
@@ -361,12 +352,10 @@ Public Event LoadBenefitFamilyAuditTrail As EventHandler(Of EventArgs(Of Guid, I
 
     <EventSubscription("Set Transfer Family Search ID", Thread:=ThreadOption.UserInterface)> _
    Public Sub OnShowTransferFamily(ByVal sender As Object, ByVal e As EventArgs(Of Guid))
-        Dim eventCloseViewArgs = New EventArgs(Of Boolean)(True)
-
         'lock the mouse
         LockMouse()
 
-        RaiseEvent CloseYourView(Me, eventCloseViewArgs)
+        RaiseEvent CloseYourView(Me, New EventArgs(Of Boolean)(True))
 
         ' The family is fetched for transfer unless it is the one already loaded, which is used
         ' as is.
@@ -415,11 +404,11 @@ Public Event LoadBenefitFamilyAuditTrail As EventHandler(Of EventArgs(Of Guid, I
     Public Overrides Sub OnViewReady()
         MyBase.OnViewReady()
 
-        Dim usapp As cUserApplicationSettings
-        usapp = WorkItem.Services.Get(Of ILoginService)().GetUserApplicationSetting()
+        Dim userSettings As cUserApplicationSettings
+        userSettings = WorkItem.Services.Get(Of ILoginService)().GetUserApplicationSetting()
         ' IsDisconnected is set before BuildMenu, so the view already holds it when the tree is
         ' built.
-        View.IsDisconnected = usapp.IsDisconnectedLogin
+        View.IsDisconnected = userSettings.IsDisconnectedLogin
 
         BuildMenu()
     End Sub
@@ -509,13 +498,13 @@ Public Event LoadBenefitFamilyAuditTrail As EventHandler(Of EventArgs(Of Guid, I
         Dim useFarmersMarket As Boolean
         Dim useEmergencyPreparedness As Boolean
 
-        Dim sysParamSkipVoterRegistration As cSystemParameter = _systemParameterService.GetSystemParameter(STATE_USE_VOTER_REGISTRATION)
+        Dim voterRegistrationParameter As cSystemParameter = _systemParameterService.GetSystemParameter(STATE_USE_VOTER_REGISTRATION)
 
         ' Voter registration stays on unless the parameter, trimmed and uppercased, is exactly
         ' "NO"; empty, blank or any other value leaves it on. This is the opposite default to
         ' farmers market and emergency preparedness below.
-        If Not String.IsNullOrWhiteSpace(sysParamSkipVoterRegistration.CharacterValue) AndAlso sysParamSkipVoterRegistration.CharacterValue.Trim().ToUpper() = "NO" Then
-            useVoterRegistration = (sysParamSkipVoterRegistration.CharacterValue.Trim().ToUpper() <> "NO")
+        If Not String.IsNullOrWhiteSpace(voterRegistrationParameter.CharacterValue) AndAlso voterRegistrationParameter.CharacterValue.Trim().ToUpper() = "NO" Then
+            useVoterRegistration = (voterRegistrationParameter.CharacterValue.Trim().ToUpper() <> "NO")
         End If
 
         If Not String.IsNullOrWhiteSpace(Me.StateUseFarmersMarket) Then
@@ -538,39 +527,39 @@ Public Event LoadBenefitFamilyAuditTrail As EventHandler(Of EventArgs(Of Guid, I
 
     Private Sub UpdateMenu()
         If _datamodule.BenefitFamily IsNot Nothing Then
-            Dim paylist As New ClientList(Of cParticipant)
-            Dim _isPregnant As Boolean = False
-            Dim _isChild As Boolean = False
+            Dim participants As ClientList(Of cParticipant)
+            Dim isPregnant As Boolean = False
+            Dim isChild As Boolean = False
             ' ShowingOverAgeAndDeceased widens the scan to all participants. Otherwise only
             ' current participants decide which areas are enabled.
             If _datamodule.ShowingOverAgeAndDeceased Then
-                paylist = _datamodule.BenefitFamily.AllParticipants
+                participants = _datamodule.BenefitFamily.AllParticipants
             Else
-                paylist = _datamodule.BenefitFamily.CurrentParticipants
+                participants = _datamodule.BenefitFamily.CurrentParticipants
             End If
 
             ' A participant with no MostRecentParticipantStatus is skipped. An empty list leaves
             ' both flags False, so the family areas are enabled with neither group.
-            For Each _participant As cParticipant In paylist
-                If _participant.MostRecentParticipantStatus IsNot Nothing Then
-                    If Not _isPregnant Then
+            For Each participant As cParticipant In participants
+                If participant.MostRecentParticipantStatus IsNot Nothing Then
+                    If Not isPregnant Then
                         ' Pregnant, breastfeeding and not-breastfeeding participants all set the
                         ' same flag. Once a flag is True it is not re-tested.
-                        _isPregnant = _participant.IsPregnant OrElse _participant.IsBreastfeeding OrElse _participant.IsNotBreastfeeding
+                        isPregnant = participant.IsPregnant OrElse participant.IsBreastfeeding OrElse participant.IsNotBreastfeeding
                     End If
 
-                    If Not _isChild Then
-                        _isChild = _participant.IsChild OrElse _participant.IsInfant
+                    If Not isChild Then
+                        isChild = participant.IsChild OrElse participant.IsInfant
                     End If
                 End If
 
                 ' The loop can stop once both groups are found, because neither flag can go back
                 ' to False.
-                If _isPregnant = True And _isChild = True Then
+                If isPregnant = True And isChild = True Then
                     Exit For
                 End If
             Next
-            View.EnabledMenu(_isPregnant, _isChild)
+            View.EnabledMenu(isPregnant, isChild)
         Else
             ' With no family loaded, the family areas are disabled, whatever the participants were
             ' before.
@@ -597,27 +586,27 @@ Public Event LoadBenefitFamilyAuditTrail As EventHandler(Of EventArgs(Of Guid, I
 #Region " Method: CanMoveFromView "
 
     Public Function CanMoveFromView(ByVal nodeName As String) As Boolean
-        Dim msgObject As String
+        Dim uiArea As String
         ' The search nodes share one UI area. Any node not listed is treated as part of the
         ' benefit family area.
         Select Case nodeName
             Case "nodeClinicServicesBenefitsAvailableList"
-                msgObject = "ClinicServices.BenefitsAvailableList"
+                uiArea = "ClinicServices.BenefitsAvailableList"
             Case "nodeClinicServicesSearchSimple", _
                  "nodeClinicServicesSearchAdvanced", _
                  "nodeClinicServicesSearchBFPCCaseload", _
                  "nodeClinicServicesSearchBFPCAssignment", _
                  "nodeClinicServicesSearchInvestigatorFamily", _
                  "nodeClinicServicesSearchWaitingList"
-                msgObject = "ClinicServices.Search"
+                uiArea = "ClinicServices.Search"
             Case "nodeClinicServicesNewFamily"
-                msgObject = "ClinicServices.NewFamily"
+                uiArea = "ClinicServices.NewFamily"
             Case Else
-                msgObject = "ClinicServices.BenefitFamily"
+                uiArea = "ClinicServices.BenefitFamily"
         End Select
 
         ' Second starts True so that, when no subscriber objects, the move goes ahead.
-        Dim e As New EventArgs(Of String, Boolean)(msgObject, True)
+        Dim e As New EventArgs(Of String, Boolean)(uiArea, True)
         RaiseEvent ChangingCSUIArea(Me, e)
 
         ' Second starts True and is read only after the event, so a subscriber that sets it to
