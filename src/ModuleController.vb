@@ -37,40 +37,40 @@ Public Class ModuleController
 
     Private Sub LoadModules()
 
-        Dim catalogPath As TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore = WorkItem.Services.Get(Of TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore)(True)
+        Dim moduleInfoStore As TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore = WorkItem.Services.Get(Of TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore)(True)
         ' Relative file names resolve against the current directory, so it is pinned to the
         ' application folder before the catalog names are set.
         Environment.CurrentDirectory = System.Windows.Forms.Application.StartupPath
         ' The base catalog is loaded first; a delivery-method catalog may follow and adds only
         ' modules not already loaded.
-        catalogPath.SetCatalogPath("CSCatalog.xml")
+        moduleInfoStore.SetCatalogPath("CSCatalog.xml")
 
         Dim moduleEnumerator As Microsoft.Practices.CompositeUI.Services.IModuleEnumerator = WorkItem.Services.Get(Of Microsoft.Practices.CompositeUI.Services.IModuleEnumerator)(True)
         Dim modules As Microsoft.Practices.CompositeUI.Configuration.IModuleInfo() = moduleEnumerator.EnumerateModules()
 
         Dim moduleLoader As Microsoft.Practices.CompositeUI.Services.IModuleLoaderService = WorkItem.Services.Get(Of Microsoft.Practices.CompositeUI.Services.IModuleLoaderService)()
 
-        For Each module1 As Microsoft.Practices.CompositeUI.Configuration.IModuleInfo In modules
+        For Each moduleInfo As Microsoft.Practices.CompositeUI.Configuration.IModuleInfo In modules
             ' A module listed in more than one catalog, or loaded by another module, is
             ' skipped.
-            If Not CheckModuleLoaded(module1) Then
-                moduleLoader.Load(WorkItem.RootWorkItem, module1)
+            If Not CheckModuleLoaded(moduleInfo) Then
+                moduleLoader.Load(WorkItem.RootWorkItem, moduleInfo)
             End If
 
         Next
 
         ' Load other module base on food benefit delivery method
-        Dim ipSys As TALMEBEX.SystemParameterController.Interface.Services.ISystemParameterService = WorkItem.Services.Get(Of TALMEBEX.SystemParameterController.Interface.Services.ISystemParameterService)()
+        Dim systemParameterService As TALMEBEX.SystemParameterController.Interface.Services.ISystemParameterService = WorkItem.Services.Get(Of TALMEBEX.SystemParameterController.Interface.Services.ISystemParameterService)()
         ' The parameter must exist; a Nothing result throws on the next line.
-        Dim foodBenefitMethod As TALMEBEX.SystemParameterController.Interface.BusinessEntities.cSystemParameter = ipSys.GetSystemParameter("System.FoodBenefitDeliveryMethod")
+        Dim foodBenefitMethod As TALMEBEX.SystemParameterController.Interface.BusinessEntities.cSystemParameter = systemParameterService.GetSystemParameter("System.FoodBenefitDeliveryMethod")
 
         ' A blank method loads only the base catalog. Matching ignores case and surrounding
         ' spaces, so " ebt " counts as EBT. Any other value also loads nothing more.
         If Not String.IsNullOrWhiteSpace(foodBenefitMethod.CharacterValue) Then
             If foodBenefitMethod.CharacterValue.Trim().ToUpper() = "EBT" Then
 
-                catalogPath = WorkItem.Services.Get(Of TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore)(True)
-                catalogPath.SetCatalogPath("CSEBTCatalog.xml")
+                moduleInfoStore = WorkItem.Services.Get(Of TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore)(True)
+                moduleInfoStore.SetCatalogPath("CSEBTCatalog.xml")
 
                 WorkItem.Services.Get(Of Microsoft.Practices.CompositeUI.Services.IModuleEnumerator)(True)
                 modules = moduleEnumerator.EnumerateModules()
@@ -86,8 +86,8 @@ Public Class ModuleController
 
             ElseIf foodBenefitMethod.CharacterValue.Trim().ToUpper() = "FI" Then
 
-                catalogPath = WorkItem.Services.Get(Of TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore)(True)
-                catalogPath.SetCatalogPath("CSFICatalog.xml")
+                moduleInfoStore = WorkItem.Services.Get(Of TALMEBEX.Infrastructure.Library.Services.IModuleInfoStore)(True)
+                moduleInfoStore.SetCatalogPath("CSFICatalog.xml")
 
                 WorkItem.Services.Get(Of Microsoft.Practices.CompositeUI.Services.IModuleEnumerator)(True)
                 modules = moduleEnumerator.EnumerateModules()
@@ -111,13 +111,13 @@ Public Class ModuleController
     ''' case-insensitive, so "CS.dll" matches " cs.dll ". Only an equal file name counts as
     ''' loaded.
     ''' </summary>
-    Private Function CheckModuleLoaded(ByVal module1 As Microsoft.Practices.CompositeUI.Configuration.IModuleInfo) As Boolean
+    Private Function CheckModuleLoaded(ByVal moduleInfo As Microsoft.Practices.CompositeUI.Configuration.IModuleInfo) As Boolean
 
         ' Read fresh on each call, so modules loaded earlier in the same loop are seen and not
         ' loaded twice.
         Dim loadedModulesList As IList(Of Microsoft.Practices.CompositeUI.Services.LoadedModuleInfo) = WorkItem.Services.Get(Of Microsoft.Practices.CompositeUI.Services.IModuleLoaderService)().LoadedModules
         For Each loadedModule As Microsoft.Practices.CompositeUI.Services.LoadedModuleInfo In loadedModulesList
-            If loadedModule.Assembly.ManifestModule.Name.Trim().Equals(module1.AssemblyFile.ToString().Trim(), StringComparison.CurrentCultureIgnoreCase) Then
+            If loadedModule.Assembly.ManifestModule.Name.Trim().Equals(moduleInfo.AssemblyFile.ToString().Trim(), StringComparison.CurrentCultureIgnoreCase) Then
                 Return True
             End If
         Next
@@ -216,10 +216,10 @@ Public Class ModuleController
 
 
         ' Load Family base on session value
-        Dim disSer As TALMEBEX.ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of TALMEBEX.ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
+        Dim dataModuleService As TALMEBEX.ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of TALMEBEX.ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
         ' Cleared before a family or search is opened, so data from the previous visit is not
         ' shown.
-        disSer.ClearBenefitFamilyDataset()
+        dataModuleService.ClearBenefitFamilyDataset()
 
         ' FamilyID is taken once; removing it means the next LoadCS opens the search instead.
         If (WorkItem.RootWorkItem.Items.Contains("FamilyID")) Then ' If press back button from CS Alert
@@ -304,10 +304,8 @@ Public Class ModuleController
         ' Third fields of the args.
         If e.First.IsEqual("CS") Then
 
-            Dim HandleCSError As TALMEBEX.Infrastructure.Interface.BusinessEntities.IHandleErrorAndDeltaInterface = New Services.HandleCSError(WorkItem)
-
             e.Second = True
-            e.Third = HandleCSError
+            e.Third = New Services.HandleCSError(WorkItem)
 
         End If
 

@@ -42,8 +42,8 @@ Public Class HandleCSError
             ' Every exception is swallowed here, so callers only ever see an empty result and must
             ' supply their own message.
             Try
-                Using cs As New GZipCompression(Of BenefitFamilyDatasetEntity)
-                    Dim result As BenefitFamilyDatasetEntity = cs.Decompress(entityByte)
+                Using compression As New GZipCompression(Of BenefitFamilyDatasetEntity)
+                    Dim result As BenefitFamilyDatasetEntity = compression.Decompress(entityByte)
                     ' Serializing with DataContractSerializer produces the same XML form that
                     ' UploadDataInDelta reads back, so the displayed text can be edited and
                     ' resubmitted.
@@ -52,12 +52,12 @@ Public Class HandleCSError
                     serializer.WriteObject(stream, result)
 
                     stream.Position = 0
-                    Dim sc As String = Encoding.UTF8.GetString(stream.ToArray())
+                    Dim xml As String = Encoding.UTF8.GetString(stream.ToArray())
 
                     stream.Close()
                     ' Parsing and calling ToString re-indents the single-line serializer output so
                     ' the XML is readable.
-                    entityData = XDocument.Parse(sc).ToString()
+                    entityData = XDocument.Parse(xml).ToString()
                 End Using
             Catch ex As Exception
 
@@ -69,10 +69,9 @@ Public Class HandleCSError
     End Function
 
     Public Function GetError(ByVal errorId As Integer) As String Implements IHandleErrorAndDeltaInterface.GetError
-        Dim data As String = Nothing
-        Dim compressedbyte As Byte() = _systemAdminService.GetTheError(errorId)
+        Dim compressedBytes As Byte() = _systemAdminService.GetTheError(errorId)
 
-        data = DeserializeByteToEntity(compressedbyte)
+        Dim data As String = DeserializeByteToEntity(compressedBytes)
         ' A blank result means the error could not be read, so a semicolon-separated list of
         ' possible causes is returned in its place.
         If (String.IsNullOrWhiteSpace(data)) Then
@@ -117,8 +116,8 @@ Public Class HandleCSError
     ''' </summary>
     Public Function UploadDataInDelta(data As String) As String() Implements IHandleErrorAndDeltaInterface.UploadDataInDelta
 
-        Dim Stream As New MemoryStream(Encoding.UTF8.GetBytes(data))
-        Dim entity As BenefitFamilyDatasetEntity = CType(New DataContractSerializer(GetType(BenefitFamilyDatasetEntity)).ReadObject(Stream), BenefitFamilyDatasetEntity)
+        Dim stream As New MemoryStream(Encoding.UTF8.GetBytes(data))
+        Dim entity As BenefitFamilyDatasetEntity = CType(New DataContractSerializer(GetType(BenefitFamilyDatasetEntity)).ReadObject(stream), BenefitFamilyDatasetEntity)
         Dim clinicProxyService As IClinicProxyService = _rootWorkItem.Services.Get(Of IClinicProxyService)(True)
         Dim systemParameterService As ISystemParameterService = _rootWorkItem.Services.Get(Of ISystemParameterService)(True)
         ' Only a value matching "EBT" turns EBT on; a blank or any other value leaves it off.
