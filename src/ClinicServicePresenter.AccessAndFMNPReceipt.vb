@@ -32,37 +32,37 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             Return
         End If
         Dim toolStripItem As ToolStripItem = DirectCast(sender, ToolStripItem)
-        Dim tot() As String = toolStripItem.Text.Split(New Char() {"-"c})
-        Dim num As Integer = 0
+        Dim parts() As String = toolStripItem.Text.Split(New Char() {"-"c})
+        Dim ffFamilyId As Integer = 0
         ' The number before the first "-" in the item text is sent with the family id. Text
         ' that has no such number, or whose number does not parse, sends 0.
-        If (tot IsNot Nothing) AndAlso (tot.GetLength(0) > 0) AndAlso (Not String.IsNullOrWhiteSpace(tot(0))) AndAlso (Not Integer.TryParse(tot(0).Trim(), num)) Then
-            num = 0
+        If (parts IsNot Nothing) AndAlso (parts.GetLength(0) > 0) AndAlso (Not String.IsNullOrWhiteSpace(parts(0))) AndAlso (Not Integer.TryParse(parts(0).Trim(), ffFamilyId)) Then
+            ffFamilyId = 0
         End If
         'send benefit family id and local agency and clinic id
-        tot = toolStripItem.Tag.ToString.Split(New Char() {","c})
-        Dim benefitFamilyId As Guid = New Guid(tot(0))
-        Dim localAgencyId As Guid = New Guid(tot(1))
-        Dim clinicId As Guid = New Guid(tot(2))
+        parts = toolStripItem.Tag.ToString.Split(New Char() {","c})
+        Dim benefitFamilyId As Guid = New Guid(parts(0))
+        Dim localAgencyId As Guid = New Guid(parts(1))
+        Dim clinicId As Guid = New Guid(parts(2))
         Dim unitAccess As IUnitAccess = Me.GetAccess("IN Family", localAgencyId, clinicId)
         If unitAccess IsNot Nothing AndAlso unitAccess.CanAccess Then
             Me.RemoveMenuItems()
             ' The family id is raised before the view closes, while this presenter is still
             ' active.
-            RaiseEvent SendSearchResultID(Me, New Infrastructure.Interface.EventArgs(Of Guid, Integer)(benefitFamilyId, num))
+            RaiseEvent SendSearchResultID(Me, New Infrastructure.Interface.EventArgs(Of Guid, Integer)(benefitFamilyId, ffFamilyId))
             Me.OnCloseView(False)
         Else
             ' Without access to the family's own agency and clinic, the check is repeated
             ' against the agency and clinic in the user's login settings. Update rights there
             ' allow a transfer to be offered instead.
             Dim loginService As LoginController.Interface.Services.ILoginService = Me.WorkItem.Services.Get(Of LoginController.Interface.Services.ILoginService)(True)
-            Dim flag = False
+            Dim transferOffered = False
             If loginService IsNot Nothing Then
-                Dim login As Guid = loginService.GetUserApplicationSetting().LAID
-                Dim value As Guid = loginService.GetUserApplicationSetting().ClinicID
-                unitAccess = Me.GetAccess("IN Family", login, value)
+                Dim loginAgencyId As Guid = loginService.GetUserApplicationSetting().LAID
+                Dim loginClinicId As Guid = loginService.GetUserApplicationSetting().ClinicID
+                unitAccess = Me.GetAccess("IN Family", loginAgencyId, loginClinicId)
                 If unitAccess IsNot Nothing AndAlso unitAccess.UpdateLevel <> Infrastructure.Interface.Level.None Then
-                    flag = True
+                    transferOffered = True
                     Dim result = MessageBox.Show("You do not have an update permission to this family, would you like to perform a transfer?", "Question", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
                     If result.Equals(System.Windows.Forms.DialogResult.Yes) Then
@@ -74,7 +74,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             End If
             ' Reached when there is no login service or no update level at the login unit. A
             ' user who declined the transfer is not shown this message.
-            If Not flag Then
+            If Not transferOffered Then
                 MessageBox.Show("You do not have permissions to this Benefit Family")
             End If
         End If
@@ -124,63 +124,57 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     End Sub
     Public Function GetUpdatePermissionLevel(ByVal unitName As String) As Infrastructure.Interface.Level
         ' Get(Of T)(True) makes a missing service an error instead of returning Nothing.
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
-        Return sS.GetUpdatePermissionLevel("CS", unitName)
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Return securityService.GetUpdatePermissionLevel("CS", unitName)
     End Function
     Public Function GetViewPermissionLevel(ByVal unitName As String) As Infrastructure.Interface.Level
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
-        Return sS.GetViewPermissionLevel("CS", unitName)
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Return securityService.GetViewPermissionLevel("CS", unitName)
     End Function
     Public Function GetExecutePermissionLevel(ByVal unitName As String) As Infrastructure.Interface.Level
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
-        Return sS.GetExecutePermissionLevel("CS", unitName)
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Return securityService.GetExecutePermissionLevel("CS", unitName)
     End Function
     Public Function GetSecurityLevel(ByVal unitName As String) As Infrastructure.Interface.Level
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
-        Return sS.GetExecutePermissionLevel("CS", unitName)
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Return securityService.GetExecutePermissionLevel("CS", unitName)
     End Function
     Public Function GetAccess(ByVal unitName As String) As Infrastructure.Interface.IUnitAccess
         Dim dataModule As ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
         Return GetAccess(unitName, dataModule.BenefitFamily.LocalAgencyId, dataModule.BenefitFamily.ClinicId)
     End Function
     Public Function GetAccess(ByVal unitName As String, ByVal FFLocalAgencyId As Nullable(Of Short), ByVal FFClinicId As Nullable(Of Integer)) As Infrastructure.Interface.IUnitAccess
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
-        Dim iuacess As Infrastructure.Interface.IUnitAccess = sS.GetUnitPermission("CS", unitName, FFLocalAgencyId, FFClinicId)
-        Return iuacess
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Return securityService.GetUnitPermission("CS", unitName, FFLocalAgencyId, FFClinicId)
     End Function
     Public Function GetAccess(ByVal unitName As String, ByVal localAgencyId As Guid, ByVal clinicId As Guid) As Infrastructure.Interface.IUnitAccess
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
-        Dim iuacess As Infrastructure.Interface.IUnitAccess = sS.GetUnitPermission("CS", unitName, localAgencyId, clinicId)
-        Return iuacess
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Return securityService.GetUnitPermission("CS", unitName, localAgencyId, clinicId)
     End Function
     ''' <summary>
     ''' The date-based overloads call a different GetUnitPermission that takes the date and no
     ''' "CS" area argument.
     ''' </summary>
     Public Function GetAccess(ByVal unitName As String, ByVal localAgencyId As Nullable(Of Guid), ByVal clinicId As Nullable(Of Guid), ByVal dataDate As DateTime) As Infrastructure.Interface.IUnitAccess
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
-        Dim iuacess As Infrastructure.Interface.IUnitAccess = sS.GetUnitPermission(unitName, dataDate, localAgencyId, clinicId)
-        Return iuacess
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Return securityService.GetUnitPermission(unitName, dataDate, localAgencyId, clinicId)
     End Function
     Public Function GetAccess(ByVal unitName As String, ByVal localAgencyId As Nullable(Of Guid), ByVal clinicId As Nullable(Of Guid)) As Infrastructure.Interface.IUnitAccess
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
-        Dim iuacess As Infrastructure.Interface.IUnitAccess = sS.GetUnitPermission("CS", unitName, localAgencyId, clinicId)
-        Return iuacess
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Return securityService.GetUnitPermission("CS", unitName, localAgencyId, clinicId)
     End Function
     ''' <summary>
     ''' Uses the ids of the BenefitFamily currently held by the data module.
     ''' </summary>
     Public Function GetAccess(ByVal unitName As String, ByVal dataDate As DateTime) As Infrastructure.Interface.IUnitAccess
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
         Dim dataModule As ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
-        Dim iuacess As Infrastructure.Interface.IUnitAccess = sS.GetUnitPermission(unitName, dataDate, dataModule.BenefitFamily.LocalAgencyId, dataModule.BenefitFamily.ClinicId)
-        Return iuacess
+        Return securityService.GetUnitPermission(unitName, dataDate, dataModule.BenefitFamily.LocalAgencyId, dataModule.BenefitFamily.ClinicId)
     End Function
     Public Function GetUnitPermission(ByVal unitName As String) As Infrastructure.Interface.IUnitAccess
-        Dim sS As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
+        Dim securityService As SecurityController.Interface.Services.ISecurityService = Me.WorkItem.Services.Get(Of SecurityController.Interface.Services.ISecurityService)(True)
         Dim dataModule As ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
-        Dim iuacess As Infrastructure.Interface.IUnitAccess = sS.GetUnitPermission("CS", unitName, dataModule.BenefitFamily.LocalAgencyId, dataModule.BenefitFamily.ClinicId)
-        Return iuacess
+        Return securityService.GetUnitPermission("CS", unitName, dataModule.BenefitFamily.LocalAgencyId, dataModule.BenefitFamily.ClinicId)
     End Function
     ''' <summary>
     ''' Both ids are needed, or access is False. The agency id is narrowed with CShort, which
@@ -189,11 +183,11 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     ''' always passes, and any other level denies access.
     ''' </summary>
     Public Function UserCanAccessFamily(ByVal benefitFamilyId As Guid, ByVal FFLocalAgencyId As Nullable(Of Integer), ByVal FFClinicId As Nullable(Of Integer), ByVal investigatorCode As String) As Boolean
-        Dim iuaccess As Infrastructure.Interface.IUnitAccess = Nothing
+        Dim unitAccess As Infrastructure.Interface.IUnitAccess = Nothing
         If (FFClinicId.HasValue AndAlso FFLocalAgencyId.HasValue) Then
-            iuaccess = GetAccess("IN Family", New Nullable(Of Short)(CShort(FFLocalAgencyId.Value)), New Nullable(Of Integer)(FFClinicId.Value))
+            unitAccess = GetAccess("IN Family", New Nullable(Of Short)(CShort(FFLocalAgencyId.Value)), New Nullable(Of Integer)(FFClinicId.Value))
         End If
-        If iuaccess IsNot Nothing AndAlso iuaccess.CanAccess Then
+        If unitAccess IsNot Nothing AndAlso unitAccess.CanAccess Then
             If Not String.IsNullOrWhiteSpace(investigatorCode) Then
                 Dim result = GetSecurityLevel("IN - Family Investigator")
                 Select Case result
@@ -216,11 +210,11 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     ''' UserCanAccessFamily.
     ''' </summary>
     Public Function UserCanAccessTransferFamily(ByVal FFLocalAgencyId As Nullable(Of Integer), ByVal FFClinicId As Nullable(Of Integer)) As Boolean
-        Dim iuacess As Infrastructure.Interface.IUnitAccess = Nothing
+        Dim unitAccess As Infrastructure.Interface.IUnitAccess = Nothing
         Dim bStatus As Boolean = False
         If (FFClinicId.HasValue) AndAlso (FFLocalAgencyId.HasValue) Then
-            iuacess = GetAccess("AC Transfer Family", New Nullable(Of Short)(CShort(FFLocalAgencyId.Value)), New Nullable(Of Integer)(FFClinicId.Value))
-            bStatus = iuacess IsNot Nothing AndAlso iuacess.CanAccess
+            unitAccess = GetAccess("AC Transfer Family", New Nullable(Of Short)(CShort(FFLocalAgencyId.Value)), New Nullable(Of Integer)(FFClinicId.Value))
+            bStatus = unitAccess IsNot Nothing AndAlso unitAccess.CanAccess
         End If
         Return bStatus
     End Function
@@ -303,14 +297,14 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         Dim imageWidth As Single = 0.75
         Dim headerFooterHeight As Single = 0.5
         Dim headerFooterwidth As Single = 2
-        Dim footerYPos As Single = 1
+        Dim topY As Single = 1
         Dim y As Single = 1
         ' This puts the page number half an inch below the bottom margin. For example, a
         ' MarginBounds height of 950 gives 9.5 + 0.5 = 10.0 in. The footer image sits 0.5 in
-        ' higher, at signyPos.
+        ' higher, at footerImageY.
         Dim footerY As Single = (e.MarginBounds.Height / 100) + 0.5
         Dim footerX As Single = 3
-        Dim signyPos As Single = footerY - 0.5
+        Dim footerImageY As Single = footerY - 0.5
         Dim result As New ClientList(Of ClinicServicesDataModule.Interface.BusinessEntities.cParticipant)
 
         If Not HeaderImage Is Nothing Then
@@ -320,14 +314,14 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             imageHeight = HeaderImage.Height / 100
             imageWidth = HeaderImage.Width / 100
         End If
-        If _currentIndex.Equals(0) Then
-            y = footerYPos
+        If _pageIndex.Equals(0) Then
+            y = topY
             If Not HeaderImage Is Nothing Then graphic.DrawImage(HeaderImage, marginX, marginY, imageWidth, imageHeight)
             graphic.DrawString("WIC Program-Farmers’ Market Nutrition Program Receipt", headerFont, Brushes.Black, CSng(marginX + imageWidth + 0.75), CSng(marginY + 0.3))
             y += 0.5
 
         Else
-            y = footerYPos
+            y = topY
             If Not HeaderImage Is Nothing Then graphic.DrawImage(HeaderImage, marginX, marginY, imageWidth, imageHeight)
             graphic.DrawString("WIC Program-Farmers’ Market Nutrition Program Receipt", headerFont, Brushes.Black, CSng(marginX + imageWidth + 0.75), CSng(marginY + 0.3))
             y += 0.5
@@ -398,10 +392,10 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                                                 e.HasMorePages = True
                                                 nPageNo += 1
                                                 If NewPage Then
-                                                    graphic.DrawString("Page " & (_currentIndex + 1).ToString & " of " & GetTotalPages(result), font, Brushes.Black, CSng(marginX + 5.5), CSng(footerY))
+                                                    graphic.DrawString("Page " & (_pageIndex + 1).ToString & " of " & GetTotalPages(result), font, Brushes.Black, CSng(marginX + 5.5), CSng(footerY))
                                                     If Not HeaderImage Is Nothing Then graphic.DrawImage(HeaderImage, marginX, marginY, imageWidth, imageHeight)
-                                                    If Not FooterImage Is Nothing Then graphic.DrawImage(FooterImage, footerX, signyPos, headerFooterwidth, headerFooterHeight)
-                                                    _currentIndex += 1
+                                                    If Not FooterImage Is Nothing Then graphic.DrawImage(FooterImage, footerX, footerImageY, headerFooterwidth, headerFooterHeight)
+                                                    _pageIndex += 1
                                                     Return
                                                 End If
                                             Else
@@ -434,19 +428,18 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             graphic.DrawString("Signature of Participant/Endorser",
                                  font, Brushes.Black, marginX, y)
             graphic.PageUnit = GraphicsUnit.Point
-            Dim toX As Single = marginX
-            toX = CSng(marginX + 5.5)
+            Dim dateLineX As Single = CSng(marginX + 5.5)
             ' The date line runs from 5.5 in right of the margin to 540 pt (7.5 in). For
             ' example, with a 0.65 in margin it runs from 442.8 pt to 540 pt. The signature
             ' line before it stops at 300 pt.
-            graphic.DrawLine(Pens.Black, CType(toX * 72.0, Single), CType(y * 72.0, Single), 540, CType(y * 72.0, Single))
+            graphic.DrawLine(Pens.Black, CType(dateLineX * 72.0, Single), CType(y * 72.0, Single), 540, CType(y * 72.0, Single))
             graphic.PageUnit = GraphicsUnit.Inch
             graphic.DrawString("Date",
                                  font, Brushes.Black, CSng(marginX + 5.5), y)
 
         End If
-        If Not FooterImage Is Nothing Then graphic.DrawImage(FooterImage, footerX, signyPos, headerFooterwidth, headerFooterHeight)
-        graphic.DrawString("Page " & (_currentIndex + 1).ToString & " of " & GetTotalPages(result), font, Brushes.Black, CSng(marginX + 5.5), CSng(footerY))
+        If Not FooterImage Is Nothing Then graphic.DrawImage(FooterImage, footerX, footerImageY, headerFooterwidth, headerFooterHeight)
+        graphic.DrawString("Page " & (_pageIndex + 1).ToString & " of " & GetTotalPages(result), font, Brushes.Black, CSng(marginX + 5.5), CSng(footerY))
         graphic = Nothing
     End Sub
     ''' <summary>
@@ -456,25 +449,25 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     ''' </summary>
     Function GetTotalPages(ByVal result As ClientList(Of ClinicServicesDataModule.Interface.BusinessEntities.cParticipant))
         'calculate the total number of pages.
-        Dim totallist As Integer = 0
+        Dim rowCount As Integer = 0
         For Each participant As ClinicServicesDataModule.Interface.BusinessEntities.cParticipant In result
             If participant.cFMCheckBookList.Count > 0 Then
                 If Not participant.CurrentFMCheckBook.FirstCheckNr Is Nothing Then
                     If Not participant.CurrentFMCheckBook.LastCheckNr Is Nothing Then
                         If participant.CurrentFMCheckBook.InsertDt.Date = System.DateTime.Now.Date Then
-                            totallist = totallist + 1
+                            rowCount = rowCount + 1
                         End If
                     End If
                 End If
             End If
         Next
-        If totallist.Equals(0) Then
-            totallist = 1
+        If rowCount.Equals(0) Then
+            rowCount = 1
         End If
         ' Rows per page are fixed at 32 here. For example, 33 qualifying participants give
         ' Ceiling(33 / 32) = 2 pages. Zero rows are counted as 1, so an empty receipt still
         ' reports "Page 1 of 1".
-        Return CInt(Math.Ceiling(totallist / 32.0))
+        Return CInt(Math.Ceiling(rowCount / 32.0))
     End Function
 
     ''' <summary>
@@ -505,11 +498,11 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     ''' </summary>
     Private Sub PrintDocument_QueryPageSettings(sender As Object, e As System.Drawing.Printing.QueryPageSettingsEventArgs) Handles _printDocument.QueryPageSettings
         With e.PageSettings
-            Dim mar As System.Drawing.Printing.Margins = .Margins
-            mar.Top = 75
-            mar.Bottom = 75
-            mar.Right = 60
-            mar.Left = 65
+            Dim margins As System.Drawing.Printing.Margins = .Margins
+            margins.Top = 75
+            margins.Bottom = 75
+            margins.Right = 60
+            margins.Left = 65
         End With
     End Sub
     ''' <summary>
@@ -519,18 +512,18 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     Public Sub GetUIOutputImages()
 
         Try
-            Dim objList As ClientList(Of cUIOutputImage)
+            Dim images As ClientList(Of cUIOutputImage)
             Dim service = Me.WorkItem.Services.[Get](Of UIOutputImageController.Interface.Services.IUIOutputImageService)(True)
 
-            objList = service.GetUIOutputImages()
+            images = service.GetUIOutputImages()
 
-            Dim htGetProperty As New Hashtable()
-            htGetProperty.Add("ImageTypeCd", "CLNS")
+            Dim criteria As New Hashtable()
+            criteria.Add("ImageTypeCd", "CLNS")
 
-            _headerImage = DirectCast(objList.FindFirstInTheList(htGetProperty), cUIOutputImage)
-            htGetProperty.Clear()
-            htGetProperty.Add("ImageTypeCd", "BRST")
-            _footerImage = DirectCast(objList.FindFirstInTheList(htGetProperty), cUIOutputImage)
+            _headerImage = DirectCast(images.FindFirstInTheList(criteria), cUIOutputImage)
+            criteria.Clear()
+            criteria.Add("ImageTypeCd", "BRST")
+            _footerImage = DirectCast(images.FindFirstInTheList(criteria), cUIOutputImage)
         Catch ex As Exception
 
         End Try
@@ -541,8 +534,8 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 #Region "Properties"
     Public ReadOnly Property HeadOfHouseHoldLabel() As String
         Get
-            Dim sysParam As SystemParameterController.Interface.Services.ISystemParameterService = Me.WorkItem.Services.Get(Of SystemParameterController.Interface.Services.ISystemParameterService)()
-            Return sysParam.GetSystemParameter("ClinicServices.HeadofHouseholdLabelToUse").CharacterValue
+            Dim systemParameterService As SystemParameterController.Interface.Services.ISystemParameterService = Me.WorkItem.Services.Get(Of SystemParameterController.Interface.Services.ISystemParameterService)()
+            Return systemParameterService.GetSystemParameter("ClinicServices.HeadofHouseholdLabelToUse").CharacterValue
         End Get
     End Property
     Public ReadOnly Property HeaderImage() As Image

@@ -33,9 +33,8 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 
     <EventSubscription("CheckIncomeGuidelines", Thread:=ThreadOption.UserInterface)> _
     Public Sub CheckIncomeGuidelines(ByVal sender As Object, ByVal e As Infrastructure.Interface.EventArgs(Of Integer, String, Decimal))
-        Dim inc As Decimal = Me.GetUSDAInc(e.First, DirectCast(e.Second, String))
         ' The result goes back to the publisher through e.Third.
-        e.Third = inc
+        e.Third = Me.GetUSDAInc(e.First, e.Second)
     End Sub
 
     <CommandHandler("Recent Family")> _
@@ -82,7 +81,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     Protected Sub OnRRSignatureCapture(ByVal sender As Object, ByVal e As EventArgs)
 
         Dim clinicDataModuleService As ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
-        Dim spp_userText As List(Of Guid) = Me.GetSignatureFromPadByType()
+        Dim padPromptIds As List(Of Guid) = Me.GetSignatureFromPadByType()
         ' Setting signatures aside and capturing happen only when
         ' CheckAndSaveForUIOutputPrompt returns True.
         If Me.CheckAndSaveForUIOutputPrompt Then
@@ -93,15 +92,13 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                     ' any participant in the family points to it through SI_ID. A linked
                     ' signature is always kept.
                     Dim deleteSignature As Boolean = True
-                    If spp_userText.Contains(sig.SPP_ID.Value) Then
+                    If padPromptIds.Contains(sig.SPP_ID.Value) Then
                         deleteSignature = False
                         'check if the SignatureImage belongs to any participant in the BenefitFamily.
                         For Each participant As cParticipant In clinicDataModuleService.BenefitFamily.AllParticipants
                             If participant.SortedCertificationList.Where(Function(cert)
                                                                              Return (cert IsNot Nothing AndAlso cert.SI_ID IsNot Nothing AndAlso (cert.SI_ID = sig.ID))
-                                                                         End Function).Select(Function(cert)
-                                                                                                  Return cert
-                                                                                              End Function).FirstOrDefault IsNot Nothing Then
+                                                                         End Function).FirstOrDefault IsNot Nothing Then
                                 deleteSignature = True
                                 Exit For
                             End If
@@ -141,14 +138,13 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     ''' that one participant. A response without an error message is passed to SaveRRSignature.
     ''' </summary>
     Protected Sub CaptureSignature(ByVal participantId As Guid)
-        Dim response As New TALMEBEX.SignatureCaptureController.Interface.BusinessEntities.SignatureResponse
+        Dim response As TALMEBEX.SignatureCaptureController.Interface.BusinessEntities.SignatureResponse
         Dim clinicDataModuleService As ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
-        Dim activeparticipantnotsigned As New ClientList(Of cParticipant)
+        Dim activeParticipantsNotSigned As New ClientList(Of cParticipant)
         Dim request As New TALMEBEX.SignatureCaptureController.Interface.BusinessEntities.SignatureRequest
-        Dim Variable As String = Nothing
+        Dim signeeNames As String = Nothing
         If Not clinicDataModuleService.BenefitFamily Is Nothing Then
             request.SignaturePadText = String.Empty
-            Dim persontext As String = Me.HeadOfHouseHoldLabel
             If request.PersonType Is Nothing Then
                 request.PersonType = New ClientList(Of String)
             Else
@@ -157,7 +153,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             ' The person type list always starts with an empty entry and the head of household
             ' label. "Proxy" is added only when the family has a proxy.
             request.PersonType.Add(String.Empty)
-            request.PersonType.Add(persontext)
+            request.PersonType.Add(Me.HeadOfHouseHoldLabel)
             If clinicDataModuleService.BenefitFamily.Proxy IsNot Nothing Then
                 request.PersonType.Add("Proxy")
             End If
@@ -175,42 +171,40 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             request.Signees = clinicDataModuleService.BenefitFamily.GetSignees()
 
 
-            Dim ds As List(Of KeyValuePair(Of String, DateTime)) = New List(Of KeyValuePair(Of String, Date))
-            ' Nothing converted to Guid is Guid.Empty, so both tests select the family-wide
-            ' capture.
-            If (participantId.Equals(CType(Nothing, Guid)) OrElse participantId.Equals(Guid.Empty)) Then
-                activeparticipantnotsigned = clinicDataModuleService.BenefitFamily.GetActiveandPendingParticipantsWithNoSIRecord(False)
-                If activeparticipantnotsigned.Count >= 1 Then
-                    For Each part As cParticipant In activeparticipantnotsigned
+            Dim namesAndBirthDates As List(Of KeyValuePair(Of String, DateTime)) = New List(Of KeyValuePair(Of String, Date))
+            If participantId.Equals(Guid.Empty) Then
+                activeParticipantsNotSigned = clinicDataModuleService.BenefitFamily.GetActiveandPendingParticipantsWithNoSIRecord(False)
+                If activeParticipantsNotSigned.Count >= 1 Then
+                    For Each part As cParticipant In activeParticipantsNotSigned
                         ' Going through ToShortDateString drops the time of day, so a name
                         ' with the same birth date is listed only once.
                         Dim kv As New KeyValuePair(Of String, Date)(part.FullNameFirstNameFirst, CDate(part.BirthDtDate.Value.ToShortDateString()))
-                        If Not ds.Contains(kv) Then
-                            ds.Add(kv)
+                        If Not namesAndBirthDates.Contains(kv) Then
+                            namesAndBirthDates.Add(kv)
                         End If
                     Next
                 End If
 
-                If ds.Count > 0 Then
+                If namesAndBirthDates.Count > 0 Then
                     ' Names are ordered by birth date, oldest first, and joined with ", ".
                     ' Participants A (younger) and B (older) give "B, A".
-                    ds.Sort(Function(kv1, kv2) kv1.Value.CompareTo(kv2.Value))
+                    namesAndBirthDates.Sort(Function(kv1, kv2) kv1.Value.CompareTo(kv2.Value))
                 End If
-                For Each kv As KeyValuePair(Of String, Date) In ds
-                    If String.IsNullOrWhiteSpace(Variable) Then
+                For Each kv As KeyValuePair(Of String, Date) In namesAndBirthDates
+                    If String.IsNullOrWhiteSpace(signeeNames) Then
 
                         ' The first name is assigned directly so the list gets no leading
                         ' separator.
-                        Variable = kv.Key
+                        signeeNames = kv.Key
 
                     Else
-                        Variable = Variable + ", " + kv.Key
+                        signeeNames = signeeNames + ", " + kv.Key
                     End If
 
 
                 Next
 
-                request.Variable = Variable
+                request.Variable = signeeNames
 
             Else
                 Dim individual As cParticipant = clinicDataModuleService.BenefitFamily.AllParticipants.FirstOrDefault(Function(per) per.ID = participantId)
@@ -241,9 +235,8 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         Dim clinicDataModuleService As ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
         Dim loginService As ILoginService = Me.WorkItem.Services.Get(Of ILoginService)(True)
         Dim sig As New cSignatureImage(clinicDataModuleService.BenefitFamily.ID)
-        Dim spp_userText As List(Of String) = Me.GetSignatureFromPadByDisplayText()
-        Dim stfpId As Guid = Guid.Empty
-        stfpId = loginService.GetStfpID
+        Dim padPromptTexts As List(Of String) = Me.GetSignatureFromPadByDisplayText()
+        Dim stfpId As Guid = loginService.GetStfpID
         If Not response Is Nothing Then
             If Not response.ImageCapture Is Nothing Then
                 sig.CapturedImage = response.ImageCapture
@@ -267,13 +260,12 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             sig.UserText = response.SignaturePadText
             clinicDataModuleService.BenefitFamily.cSignatureImageList.Add(sig)
 
-            Dim activeParticipantDOBList As New ClientList(Of cParticipant)
             Dim activeParticipantList As New ClientList(Of cParticipant)
-            If (participantId.Equals(CType(Nothing, Guid)) OrElse participantId.Equals(Guid.Empty)) Then
+            If participantId.Equals(Guid.Empty) Then
 
                 Dim activeParticipants As ClientList(Of cParticipant) = clinicDataModuleService.BenefitFamily.GetActiveandPendingParticipantsWithNoSIRecord(False)
 
-                Dim displayTextArray As String() = Me.GetNameFromUserText(sig.UserText, spp_userText)
+                Dim displayTextArray As String() = Me.GetNameFromUserText(sig.UserText, padPromptTexts)
 
                 'Participant List From The UserText 
                 activeParticipantList.AddRange(
@@ -282,9 +274,6 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                                                  ' same form CaptureSignature put into the pad text.
                                                  Return displayTextArray IsNot Nothing AndAlso displayTextArray.Contains(ap.FullNameFirstNameFirst)
                                              End Function
-                    ).Select(Function(part)
-                                 Return part
-                             End Function
                     ).ToList()
                 )
                 ' Only certifications without a signature link get one, and an SI_ID already
@@ -328,16 +317,16 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         End If
     End Sub
 
-    Public Function GetNameFromUserText(ByVal UserText As String, ByVal spp_userText As List(Of String)) As Object
-        Dim participantname As String() = Nothing
+    Public Function GetNameFromUserText(ByVal UserText As String, ByVal padPromptTexts As List(Of String)) As Object
+        Dim participantNames As String() = Nothing
         ' {0} is replaced with an empty string so only the fixed part of each pad text is
         ' searched for, and the first match wins. When none matches, Nothing is returned.
-        Dim spp_text As String = spp_userText.Find(Function(text) UserText.Contains(String.Format(text, "")))
-        If Not String.IsNullOrWhiteSpace(spp_text) Then
-            participantname = UserText.Trim.Substring(String.Format(spp_text, "").Trim.Length, UserText.Trim.Length - (String.Format(spp_text, "").Trim.Length)).Trim.Replace(", ", ",").Split(","c)
+        Dim padPromptText As String = padPromptTexts.Find(Function(text) UserText.Contains(String.Format(text, "")))
+        If Not String.IsNullOrWhiteSpace(padPromptText) Then
+            participantNames = UserText.Trim.Substring(String.Format(padPromptText, "").Trim.Length, UserText.Trim.Length - (String.Format(padPromptText, "").Trim.Length)).Trim.Replace(", ", ",").Split(","c)
         End If
 
-        Return participantname
+        Return participantNames
     End Function
 
     Protected Overrides Sub ViewUploadUnappliedData()
@@ -353,16 +342,16 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     Protected Sub OnShowOverAgeAndDeceased(ByVal sender As Object, ByVal e As EventArgs)
         Dim errorMessages As ClientList(Of cErrorMessage) = Me.GetErrorMessages()
         If (errorMessages.Count > 0) Then
-            System.Windows.Forms.MessageBox.Show(Me.GetErrorMessagesString(errorMessages).ToString, "Information", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Information)
+            System.Windows.Forms.MessageBox.Show(Me.GetErrorMessagesString(errorMessages), "Information", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Information)
 
             ' With errors pending, the over-age/deceased flag on the service is left unchanged
             ' and only the menu check is inverted.
-            _menuItemShowOverAgeAndDeceased.Checked = (_menuItemShowOverAgeAndDeceased.Checked <> True)
+            _menuItemShowOverAgeAndDeceased.Checked = Not _menuItemShowOverAgeAndDeceased.Checked
             Exit Sub
         End If
         Dim service As TALMEBEX.ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of TALMEBEX.ClinicServicesDataModule.Interface.Services.IClinicServicesDataModuleService)()
         '' set the over-age /deceased viewing state flag
-        service.ShowingOverAgeAndDeceased = (service.ShowingOverAgeAndDeceased <> True)
+        service.ShowingOverAgeAndDeceased = Not service.ShowingOverAgeAndDeceased
         If (service.BenefitFamily IsNot Nothing) Then
             ''Refresh the Tree view
             RaiseEvent UpdateNavigationTreeview(Me, New System.EventArgs)
@@ -379,12 +368,10 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     <CommandHandler("FMNPReceiptPrintout")> _
     Protected Sub OnFMNPReceiptPrintout(ByVal sender As Object, ByVal e As EventArgs)
 
-        Dim printPreviewDialog As New System.Windows.Forms.PrintPreviewDialog()
-        ' Reset before the images are loaded, so each printout starts from index 0.
-        _currentIndex = 0
+        ' Reset before the images are loaded, so each printout starts on its first page.
+        _pageIndex = 0
 
         Me.GetUIOutputImages()
-        printPreviewDialog.Document = _printDocument
         ' Any failure to print ends in a message, and nothing is rethrown.
         Try
             _printDocument.Print()
@@ -397,7 +384,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         End Try
     End Sub
 
-    Private Function ReThrowException(ByVal ex As Exception) As Microsoft.VisualBasic.MsgBoxResult
+    Private Function AskToRetryConnection(ByVal ex As Exception) As Microsoft.VisualBasic.MsgBoxResult
         Return MessageBox.Show("The workstation or application cannot communicate with the server." + vbCrLf + _
                                         "When the connectivity problem has been resolved, press Retry;" + vbCrLf + _
                                         "otherwise, press Cancel to close the application.", _
@@ -406,7 +393,6 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     <CommandHandler("GeneralSignatureDocumentPrintout")> _
     Protected Sub OnGeneralSignatureDocumentPrintout(ByVal sender As Object, ByVal e As EventArgs)
         Dim clinicService As IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
-        Dim selectedParticipant As cParticipant = clinicService.CurrentParticipant
         If clinicService.BenefitFamily IsNot Nothing Then
             ' Template 28 is printed whatever the output language.
             If String.IsNullOrWhiteSpace(clinicService.BenefitFamily.OutputLanguageCd) OrElse clinicService.BenefitFamily.OutputLanguageCd.Trim.ToUpper = "ENGL" Then

@@ -27,12 +27,11 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     Public Function GetMonthLastDay(ByVal dCurrDate As Date) As Date
         ' DaysInMonth accounts for leap years: February gives day 29 in a leap year and day 28
         ' otherwise. Any time of day on the input is dropped.
-        Dim obj As Date = dCurrDate
         'Get the last day of this month
-        Dim iDayCount As Integer = DateTime.DaysInMonth(obj.Year, obj.Month)
+        Dim iDayCount As Integer = DateTime.DaysInMonth(dCurrDate.Year, dCurrDate.Month)
         'Function:  DateSerial(intYear, intMonth, intDate)
         '        Returns a date value that represents the specified year, month, and day.
-        Return DateSerial(obj.Year, obj.Month, iDayCount)
+        Return DateSerial(dCurrDate.Year, dCurrDate.Month, iDayCount)
     End Function
 
     ''' <summary>
@@ -140,8 +139,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             ' When both stored fields are set for theDate, the stored answer is returned for
             ' any withPrompt, and no question is asked. Cancel never fills them, so a
             ' cancelled question is asked again on the next call.
-            result = participant.ChildCertificationIn.Value
-            Return result
+            Return participant.ChildCertificationIn.Value
         End If
         If withPrompt Then
             Dim choice As Byte = AskIfIsItForChildCertification(needCancel)
@@ -150,7 +148,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             ' participant unchanged.
             Select Case choice
                 Case 1, 2
-                    result = CBool(IIf(choice = 1, False, True))
+                    result = (choice = 2)
                     participant.ChildCertificationIn = result
                     ' Both fields are set together so that the early return above skips the
                     ' prompt next time. A DateTimeOffset built from a Date takes the local

@@ -147,16 +147,14 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 
             ' The True argument makes this a required lookup, so it does not hand back
             ' Nothing.
-            Dim service As ISecurityService = Me.WorkItem.Services.Get(Of ISecurityService)(True)
+            Dim securityService As ISecurityService = Me.WorkItem.Services.Get(Of ISecurityService)(True)
 
-            Dim signaturePromptControllerService As IUnitAccess = Nothing
-
-            ' This holds the "MN View and Upload Deltas" permission. The task is always added,
-            ' but it is enabled only when this permission exists and CanExecute is set.
-            Dim signaturePad As IUnitAccess = service.GetUnitPermission("CS", "MN View and Upload Deltas")
+            ' The task is always added, but it is enabled only when this permission exists and
+            ' CanExecute is set.
+            Dim viewUploadDeltasPermission As IUnitAccess = securityService.GetUnitPermission("CS", "MN View and Upload Deltas")
 
             'Always enable the view and upload delta task in all views.
-            Me.AddViewUploadUnappliedDataTask("View/Upload Unapplied Deltas", "View/Upload Unapplied Deltas", Not signaturePad Is Nothing AndAlso signaturePad.CanExecute)
+            Me.AddViewUploadUnappliedDataTask("View/Upload Unapplied Deltas", "View/Upload Unapplied Deltas", Not viewUploadDeltasPermission Is Nothing AndAlso viewUploadDeltasPermission.CanExecute)
 
             Dim clinicServicesDataModuleService As IClinicServicesDataModuleService = Me.WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
 
@@ -191,9 +189,9 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                 ' With no family loaded, both permissions stay Nothing. R&R Signature Capture
                 ' and Document Scan are then added disabled.
                 If Not clinicServicesDataModuleService.BenefitFamily Is Nothing Then
-                    rrCapturePermission = service.GetUnitPermission("CS", "MN RR Signature Capture", clinicServicesDataModuleService.BenefitFamily.LocalAgencyId, clinicServicesDataModuleService.BenefitFamily.ClinicId)
+                    rrCapturePermission = securityService.GetUnitPermission("CS", "MN RR Signature Capture", clinicServicesDataModuleService.BenefitFamily.LocalAgencyId, clinicServicesDataModuleService.BenefitFamily.ClinicId)
                     hasNonSignedSiApplication = Not clinicServicesDataModuleService.BenefitFamily.CurrentActiveandPendingParticipantsWithNoSIRecord Is Nothing AndAlso clinicServicesDataModuleService.BenefitFamily.CurrentActiveandPendingParticipantsWithNoSIRecord.Count > 0
-                    documentScanPermission = service.GetUnitPermission("CS", "MN Document Scan", clinicServicesDataModuleService.BenefitFamily.LocalAgencyId, clinicServicesDataModuleService.BenefitFamily.ClinicId)
+                    documentScanPermission = securityService.GetUnitPermission("CS", "MN Document Scan", clinicServicesDataModuleService.BenefitFamily.LocalAgencyId, clinicServicesDataModuleService.BenefitFamily.ClinicId)
                 End If
                 ' R&R capture is enabled only when view or edit is granted and at least one
                 ' active or pending participant has no SI record. For example, CanView with 2
@@ -553,7 +551,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     ''' </summary>
     Default Public ReadOnly Property GetErrorMessage(ByVal errorCode As Integer) As String
         Get
-            Return Me.WorkItem.Services.Get(Of ErrorMessageController.Interface.Services.IErrorMessageService)().GetErrorMessage(errorCode).PublicErrorDc.ToString()
+            Return Me.WorkItem.Services.Get(Of ErrorMessageController.Interface.Services.IErrorMessageService)().GetErrorMessage(errorCode).PublicErrorDc
         End Get
     End Property
 

@@ -32,17 +32,15 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 
     <CommandHandler("NoticeOfTerminationPrintout")> _
     Protected Sub OnNoticeOfTerminationPrintout(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim clincservivesdatamoduleservice = Me.WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
+        Dim clinicDataModuleService = Me.WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
 
-        Dim singleparticipant = clincservivesdatamoduleservice.CurrentParticipant
-        If clincservivesdatamoduleservice.BenefitFamily Is Nothing Then Return
-        Dim ErrorMessageService = WorkItem.Services.Get(Of IErrorMessageService)(True)
-        Dim errors As New ClientList(Of cErrorMessage)
+        If clinicDataModuleService.BenefitFamily Is Nothing Then Return
+        Dim errorMessageService = WorkItem.Services.Get(Of IErrorMessageService)(True)
 
         ' DoNotMailIn is nullable, and Nothing counts as mail allowed; only an explicit True asks
         ' first.
-        If clincservivesdatamoduleservice.BenefitFamily.DoNotMailIn.HasValue AndAlso clincservivesdatamoduleservice.BenefitFamily.DoNotMailIn.Value Then
-            Dim errormsg = ErrorMessageService.GetErrorMessage(9042)
+        If clinicDataModuleService.BenefitFamily.DoNotMailIn.HasValue AndAlso clinicDataModuleService.BenefitFamily.DoNotMailIn.Value Then
+            Dim errormsg = errorMessageService.GetErrorMessage(9042)
             ' The stored message is a format string, and the document name fills its {0}
             ' placeholder.
             errormsg.PublicErrorDc = String.Format(errormsg.PublicErrorDc, "Notice of Termination")
@@ -54,30 +52,30 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 
         ' A blank language code counts as English, and the code is trimmed and upper-cased, so "
         ' span" matches SPAN; any other code prints nothing.
-        If String.IsNullOrWhiteSpace(clincservivesdatamoduleservice.BenefitFamily.OutputLanguageCd) OrElse clincservivesdatamoduleservice.BenefitFamily.OutputLanguageCd.Trim.ToUpper = "ENGL" Then
-            If clincservivesdatamoduleservice.CurrentParticipant Is Nothing Then
-                MessageBox.Show(ErrorMessageService.GetErrorMessage(10433).PublicErrorDc, "UI Output Print", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        If String.IsNullOrWhiteSpace(clinicDataModuleService.BenefitFamily.OutputLanguageCd) OrElse clinicDataModuleService.BenefitFamily.OutputLanguageCd.Trim.ToUpper = "ENGL" Then
+            If clinicDataModuleService.CurrentParticipant Is Nothing Then
+                MessageBox.Show(errorMessageService.GetErrorMessage(10433).PublicErrorDc, "UI Output Print", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 ' Output 24 is the English notice and 25 the Spanish one; both need a family and a
                 ' current participant.
-                PrintRequestBoth(clincservivesdatamoduleservice.BenefitFamily.ID, clincservivesdatamoduleservice.CurrentParticipant.ID, 24)
+                PrintRequestBoth(clinicDataModuleService.BenefitFamily.ID, clinicDataModuleService.CurrentParticipant.ID, 24)
             End If
 
-        ElseIf clincservivesdatamoduleservice.BenefitFamily.OutputLanguageCd.Trim.ToUpper = "SPAN" Then
-            If clincservivesdatamoduleservice.CurrentParticipant Is Nothing Then
-                MessageBox.Show(ErrorMessageService.GetErrorMessage(10433).PublicErrorDc, "UI Output Print", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        ElseIf clinicDataModuleService.BenefitFamily.OutputLanguageCd.Trim.ToUpper = "SPAN" Then
+            If clinicDataModuleService.CurrentParticipant Is Nothing Then
+                MessageBox.Show(errorMessageService.GetErrorMessage(10433).PublicErrorDc, "UI Output Print", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
-                PrintRequestBoth(clincservivesdatamoduleservice.BenefitFamily.ID, clincservivesdatamoduleservice.CurrentParticipant.ID, 25)
+                PrintRequestBoth(clinicDataModuleService.BenefitFamily.ID, clinicDataModuleService.CurrentParticipant.ID, 25)
             End If
         End If
     End Sub
 
     <CommandHandler("NoticeOfWaitingListPrintout")> _
     Protected Sub OnNoticeOfWaitingListPrintout(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim clincservivesdatamoduleservice = Me.WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
-        If clincservivesdatamoduleservice.BenefitFamily Is Nothing Then Return
+        Dim clinicDataModuleService = Me.WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
+        If clinicDataModuleService.BenefitFamily Is Nothing Then Return
 
-        If clincservivesdatamoduleservice.BenefitFamily.DoNotMailIn.HasValue AndAlso clincservivesdatamoduleservice.BenefitFamily.DoNotMailIn.Value Then
+        If clinicDataModuleService.BenefitFamily.DoNotMailIn.HasValue AndAlso clinicDataModuleService.BenefitFamily.DoNotMailIn.Value Then
             Dim errormsg = Me.WorkItem.Services.Get(Of IErrorMessageService)(True).GetErrorMessage(9042)
             errormsg.PublicErrorDc = String.Format(errormsg.PublicErrorDc, "Notice of Waiting List")
             If MessageBox.Show(errormsg.PublicErrorDc, "Do Not Mail Confirmation", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
@@ -87,24 +85,23 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 
         ' Output 2 is the English notice and 3 the Spanish one, chosen by the same language rule
         ' as the other printouts.
-        If String.IsNullOrWhiteSpace(clincservivesdatamoduleservice.BenefitFamily.OutputLanguageCd) OrElse clincservivesdatamoduleservice.BenefitFamily.OutputLanguageCd.Trim.ToUpper = "ENGL" Then
-            PrintRequestBF(clincservivesdatamoduleservice.BenefitFamily.ID, 2)
-        ElseIf clincservivesdatamoduleservice.BenefitFamily.OutputLanguageCd.Trim.ToUpper = "SPAN" Then
-            PrintRequestBF(clincservivesdatamoduleservice.BenefitFamily.ID, 3)
+        If String.IsNullOrWhiteSpace(clinicDataModuleService.BenefitFamily.OutputLanguageCd) OrElse clinicDataModuleService.BenefitFamily.OutputLanguageCd.Trim.ToUpper = "ENGL" Then
+            PrintRequestBF(clinicDataModuleService.BenefitFamily.ID, 2)
+        ElseIf clinicDataModuleService.BenefitFamily.OutputLanguageCd.Trim.ToUpper = "SPAN" Then
+            PrintRequestBF(clinicDataModuleService.BenefitFamily.ID, 3)
         End If
     End Sub
 
     <CommandHandler("ReleaseOfInformationPrintout")> _
     Protected Sub OnReleaseOfInformationPrintout(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim clincservivesdatamoduleservice = WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
+        Dim clinicDataModuleService = WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
 
-        If clincservivesdatamoduleservice.CurrentParticipant Is Nothing Then
-            Dim ErrorMessageService = WorkItem.Services.Get(Of IErrorMessageService)(True)
-            Dim errors As New ClientList(Of cErrorMessage)
-            MessageBox.Show(ErrorMessageService.GetErrorMessage(10433).PublicErrorDc, "UI Output Print", MessageBoxButtons.OK, MessageBoxIcon.Information)
+        If clinicDataModuleService.CurrentParticipant Is Nothing Then
+            Dim errorMessageService = WorkItem.Services.Get(Of IErrorMessageService)(True)
+            MessageBox.Show(errorMessageService.GetErrorMessage(10433).PublicErrorDc, "UI Output Print", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
             ' Output 27 depends only on the participant, so the family language is not consulted.
-            PrintRequestParticipant(clincservivesdatamoduleservice.CurrentParticipant.ID, 27)
+            PrintRequestParticipant(clinicDataModuleService.CurrentParticipant.ID, 27)
         End If
     End Sub
 
@@ -155,13 +152,13 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                 ' DoEvents lets the status text repaint before the print call blocks the UI
                 ' thread.
                 Application.DoEvents()
-                Dim UIoutputservice = WorkItem.Services.Get(Of TALMEBEX.UIOutPutController.Interface.Services.IUIOutputService)(True)
-                Dim myvals As New Dictionary(Of Object, Object)
-                myvals.Add("@BenefitFamilyID", benefitfamilyid.ToString)
+                Dim uiOutputService = WorkItem.Services.Get(Of TALMEBEX.UIOutPutController.Interface.Services.IUIOutputService)(True)
+                Dim outputParameters As New Dictionary(Of Object, Object)
+                outputParameters.Add("@BenefitFamilyID", benefitfamilyid.ToString)
                 ' PrintUIOutput takes a Byte, so the output type must lie in 0 to 255; with Visual
                 ' Basic's default overflow checking a larger value throws OverflowException
                 ' instead of printing.
-                UIoutputservice.PrintUIOutput(CType(type, Byte), myvals)
+                uiOutputService.PrintUIOutput(CType(type, Byte), outputParameters)
             End If
         Catch ex As Exception
             Throw ex
@@ -176,15 +173,15 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     Public Sub PrintRequestParticipant(ByVal value As System.Guid, ByVal type As Integer)
         ' The service is fetched outside the Try, so a failure here happens before LockMouse and
         ' the Finally never runs.
-        Dim UIoutputservice = WorkItem.Services.Get(Of TALMEBEX.UIOutPutController.Interface.Services.IUIOutputService)(True)
+        Dim uiOutputService = WorkItem.Services.Get(Of TALMEBEX.UIOutPutController.Interface.Services.IUIOutputService)(True)
         Try
             LockMouse()
             ViewForm.ParentForm.Refresh()
             If CheckAndSaveForUIOutputPrompt() Then
                 WorkItem.RootWorkItem.EventTopics("StatusUpdate").Fire(Me, New EventArgs(Of String)("Printing..."), Nothing, PublicationScope.Global)
-                Dim myvals As New Dictionary(Of Object, Object)
-                myvals.Add("@B", value.ToString)
-                UIoutputservice.PrintUIOutput(CType(type, Byte), myvals)
+                Dim outputParameters As New Dictionary(Of Object, Object)
+                outputParameters.Add("@B", value.ToString)
+                uiOutputService.PrintUIOutput(CType(type, Byte), outputParameters)
 
             End If
 
@@ -204,12 +201,12 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             ViewForm.ParentForm.Refresh()
             If CheckAndSaveForUIOutputPrompt() Then
                 WorkItem.RootWorkItem.EventTopics("StatusUpdate").Fire(Me, New EventArgs(Of String)("Printing..."), Nothing, PublicationScope.Global)
-                Dim UIoutputservice = WorkItem.Services.Get(Of TALMEBEX.UIOutPutController.Interface.Services.IUIOutputService)(True)
-                Dim myvals As New Dictionary(Of Object, Object)
+                Dim uiOutputService = WorkItem.Services.Get(Of TALMEBEX.UIOutPutController.Interface.Services.IUIOutputService)(True)
+                Dim outputParameters As New Dictionary(Of Object, Object)
                 ' The family and participant IDs are passed as strings under the keys @B and @P.
-                myvals.Add("@B", benefitfamilyid.ToString)
-                myvals.Add("@P", ParticipantID.ToString)
-                UIoutputservice.PrintUIOutput(CType(type, Byte), myvals)
+                outputParameters.Add("@B", benefitfamilyid.ToString)
+                outputParameters.Add("@P", ParticipantID.ToString)
+                uiOutputService.PrintUIOutput(CType(type, Byte), outputParameters)
             End If
         Catch ex As Exception
             Throw ex
@@ -223,7 +220,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         Get
             ' The parameter is read again on every access, so a change to it takes effect without
             ' restarting the screen.
-            Dim sParam As cSystemParameter = CType(CObj(Me.WorkItem.Services.Get(Of Global.TALMEBEX.SystemParameterController.Interface.Services.ISystemParameterService)(True)).GetSystemParameter("ClinicServices.BreastfeedingPanel"), cSystemParameter)
+            Dim sParam As cSystemParameter = Me.WorkItem.Services.Get(Of Global.TALMEBEX.SystemParameterController.Interface.Services.ISystemParameterService)(True).GetSystemParameter("ClinicServices.BreastfeedingPanel")
             Return sParam.CharacterValue.IsEqual("YES")
         End Get
     End Property
@@ -237,29 +234,29 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     End Sub
 
     Public Function GetSignatureFromPadByDisplayText() As List(Of String)
-        Dim letters As New List(Of String)
+        Dim promptTexts As New List(Of String)
         ' The English prompt is added before the Spanish one; a missing prompt is skipped, so the
         ' list holds 0, 1 or 2 entries and a position alone does not tell the language.
-        Dim reg = _signaturePadPromtService.GetSignaturePadPrompt("RTS", "ENGL")
-        If Not reg Is Nothing Then letters.Add(reg.DisplayText)
-        reg = _signaturePadPromtService.GetSignaturePadPrompt("RTS", "SPAN")
-        If Not reg Is Nothing Then letters.Add(reg.DisplayText)
-        Return letters
+        Dim prompt = _signaturePadPromtService.GetSignaturePadPrompt("RTS", "ENGL")
+        If Not prompt Is Nothing Then promptTexts.Add(prompt.DisplayText)
+        prompt = _signaturePadPromtService.GetSignaturePadPrompt("RTS", "SPAN")
+        If Not prompt Is Nothing Then promptTexts.Add(prompt.DisplayText)
+        Return promptTexts
     End Function
 
     Public Function GetSignatureFromPadByType() As List(Of Guid)
-        Dim letters As New List(Of Guid)
+        Dim promptIds As New List(Of Guid)
         ' This is built in the same order as GetSignatureFromPadByDisplayText, so the two lists
         ' line up only when the same prompts are found by both calls.
-        Dim reg = _signaturePadPromtService.GetSignaturePadPrompt("RTS", "ENGL")
-        If Not reg Is Nothing Then letters.Add(reg.ID)
-        reg = _signaturePadPromtService.GetSignaturePadPrompt("RTS", "SPAN")
-        If Not reg Is Nothing Then letters.Add(reg.ID)
-        Return letters
+        Dim prompt = _signaturePadPromtService.GetSignaturePadPrompt("RTS", "ENGL")
+        If Not prompt Is Nothing Then promptIds.Add(prompt.ID)
+        prompt = _signaturePadPromtService.GetSignaturePadPrompt("RTS", "SPAN")
+        If Not prompt Is Nothing Then promptIds.Add(prompt.ID)
+        Return promptIds
     End Function
 
     Public Function AddEnabledForParticipantHeader() As Object
-        Dim bftab As Boolean
+        Dim hasParticipants As Boolean
 
         Dim svc = Me.WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
 
@@ -267,22 +264,20 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             If svc.ShowingOverAgeAndDeceased Then
                 ' When over-aged and deceased members are shown they also count, so the header
                 ' stays enabled for a family made up only of them.
-                bftab = (svc.BenefitFamily.CurrentParticipantsIncludingDeceasedAndOveraged.Count > 0)
+                hasParticipants = (svc.BenefitFamily.CurrentParticipantsIncludingDeceasedAndOveraged.Count > 0)
             Else
-                bftab = (svc.BenefitFamily.CurrentParticipants.Count > 0)
+                hasParticipants = (svc.BenefitFamily.CurrentParticipants.Count > 0)
             End If
 
         End If
 
         ' The result is a Boolean returned as Object; it is False when no family is loaded.
-        Return bftab
+        Return hasParticipants
     End Function
 
     Public Sub UpdateFamilyAlerts(ByVal familyAlertUpdateData As FamilyAlertUpdateData)
-        Dim eventArgs As New EventArgs(Of FamilyAlertUpdateData)(familyAlertUpdateData)
-
         ' Subscribers run on the calling thread before this returns.
-        RaiseEvent OnUpdateFamilyAlerts(Me, eventArgs)
+        RaiseEvent OnUpdateFamilyAlerts(Me, New EventArgs(Of FamilyAlertUpdateData)(familyAlertUpdateData))
     End Sub
 
     Protected Overridable Sub OnRefreshFamily()
@@ -327,11 +322,11 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     Public Function GetConfirmation(ByVal errorcode As String, ByVal displayValue As String) As Boolean
         ' The code arrives as a string and CInt converts it, so a non-numeric code throws
         ' InvalidCastException.
-        Dim myerror As cErrorMessage = Me.WorkItem.Services.Get(Of IErrorMessageService)(True).GetErrorMessage(CInt(errorcode))
+        Dim errorMsg As cErrorMessage = Me.WorkItem.Services.Get(Of IErrorMessageService)(True).GetErrorMessage(CInt(errorcode))
         ' Stray braces in the message text that are not placeholders make String.Format throw
         ' FormatException.
-        myerror.PublicErrorDc = String.Format(myerror.PublicErrorDc, displayValue)
-        Return MessageBox.Show(myerror.PublicErrorDc, "Information", MessageBoxButtons.YesNo, MessageBoxIcon.Question).Equals(DialogResult.Yes)
+        errorMsg.PublicErrorDc = String.Format(errorMsg.PublicErrorDc, displayValue)
+        Return MessageBox.Show(errorMsg.PublicErrorDc, "Information", MessageBoxButtons.YesNo, MessageBoxIcon.Question).Equals(DialogResult.Yes)
     End Function
 
     Public Function ConfirmDeletion(ByVal displayValue As String) As Boolean
@@ -411,9 +406,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     End Function
 
     Public Function GetRRSignatureFromPad(ByVal request As SignatureRequest) As SignatureResponse
-        Dim response As New SignatureResponse
-        response = _signatureservice.GetSignature(request)
-        Return response
+        Return _signatureservice.GetSignature(request)
     End Function
 
     Protected Sub DisplayErrorMessages(ByVal results As ValidationResults)

@@ -354,8 +354,6 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 #Region "ToolBar"
 
     Protected Sub AddToolBarLabels()
-        Dim clinicServices As IClinicServicesDataModuleService = WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
-
         _lblFamilyData = New ToolStripLabel()
         _lblFamily = New ToolStripLabel()
         _lblHiddenMember = New ToolStripLabel()
@@ -422,8 +420,6 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     End Sub
 
     Protected Sub AddRecentFamily()
-        Dim clinicServices As IClinicServicesDataModuleService = WorkItem.Services.Get(Of IClinicServicesDataModuleService)()
-
         _toolStripRecentFamily = New ToolStripDropDownButton()
 
 
@@ -544,7 +540,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         farmersMarketSysParam = systemParametersService.GetSystemParameter("ClinicServices.UseFarmersMarket")
         ' A missing parameter counts as off, so farmers' market receipts are dropped from the
         ' menu.
-        Dim UseFarmersMarket As Boolean = (farmersMarketSysParam IsNot Nothing AndAlso farmersMarketSysParam.CharacterValue.IsEqual("YES"))
+        Dim useFarmersMarket As Boolean = (farmersMarketSysParam IsNot Nothing AndAlso farmersMarketSysParam.CharacterValue.IsEqual("YES"))
         ' Existing printout items are removed before rebuilding, so repeated calls do not
         ' duplicate entries.
         RemovePrintoutMenuItems()
@@ -552,10 +548,10 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         If clinicServices.BenefitFamily IsNot Nothing Then
 
             Dim benefitOutputLanguageCode As String = clinicServices.BenefitFamily.OutputLanguageCd()
-            Dim cUIOutputTemplates As ClientList(Of cUIOutputTemplateReadOnly) = WorkItem.Services.Get(Of IUIOutputTemplateService)().GetUIOutputTemplates
+            Dim outputTemplates As ClientList(Of cUIOutputTemplateReadOnly) = WorkItem.Services.Get(Of IUIOutputTemplateService)().GetUIOutputTemplates
             ' Sorting by Name fixes the order in which items are raised to the print menu.
-            cUIOutputTemplates.SortList("Name", System.ComponentModel.ListSortDirection.Ascending)
-            For Each template As cUIOutputTemplateReadOnly In cUIOutputTemplates
+            outputTemplates.SortList("Name", System.ComponentModel.ListSortDirection.Ascending)
+            For Each template As cUIOutputTemplateReadOnly In outputTemplates
                 Dim displayText As String = String.Empty
                 Dim processFlag As Boolean = False
                 ' Language rules: ENGL templates show when the family's output language is blank
@@ -595,7 +591,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
                     ' check passed.
                     Select Case template.Name.Trim().ToUpper
                         Case "PRINTED FARMERS' MARKET NUTRITION PROGRAM RECEIPT", "FARMERS' MARKET NUTRITION PROGRAM RECEIPT"
-                            If UseFarmersMarket Then
+                            If useFarmersMarket Then
                                 menuItemPrint.Tag = "FMNPReceiptPrintout"
                                 AddHandler menuItemPrint.Click, AddressOf OnFMNPReceiptPrintout
                             Else

@@ -20,8 +20,6 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     <EventSubscription("Load Benefit Family Data", Thread:=ThreadOption.UserInterface)> _
     Public Sub LoadBenefitFamilyData(ByVal sender As Object, ByVal e As TALMEBEX.Infrastructure.Interface.EventArgs(Of Guid))
 
-        Dim strFamilyID As Guid = e.Data
-
     End Sub
 
 
@@ -102,10 +100,8 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
         e.Data = CheckAndSave(True)
 
         If e.Data Then
-            Dim pWorkItem = Me.WorkItem
-
-            If pWorkItem.RootWorkItem.Items.Contains("FFFamilyID") Then
-                pWorkItem.RootWorkItem.Items.Remove(pWorkItem.RootWorkItem.Items("FFFamilyID"))
+            If Me.WorkItem.RootWorkItem.Items.Contains("FFFamilyID") Then
+                Me.WorkItem.RootWorkItem.Items.Remove(Me.WorkItem.RootWorkItem.Items("FFFamilyID"))
             End If
             Me.OnCloseView()
         End If
@@ -114,10 +110,9 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 
     <EventSubscription("BeforeCardActivities", Thread:=ThreadOption.UserInterface)> _
     Public Sub BeforeCardActivities(ByVal sender As Object, ByVal e As TALMEBEX.Infrastructure.Interface.EventArgs(Of Boolean))
-        Dim bCloseWhenDone = e.Data
         ' The incoming value is the close-when-done flag. It is replaced by the save outcome, so
         ' after the call e.Data no longer holds what the publisher sent.
-        e.Data = CheckAndSaveForCardActivities(bCloseWhenDone)
+        e.Data = CheckAndSaveForCardActivities(e.Data)
     End Sub
 
     ''' <summary>
@@ -167,7 +162,7 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             ' Pending error messages block entry to the family area. No save is attempted, and
             ' e.Second = False tells the publisher to cancel the switch.
             If pErrorMessages.Count > 0 Then
-                MessageBox.Show(GetErrorMessagesString(pErrorMessages).ToString(), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+                MessageBox.Show(GetErrorMessagesString(pErrorMessages), "Information", MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
                 e.Second = False
                 Exit Sub
             End If
@@ -213,13 +208,13 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
 
             'Check to see if the Family has at least one participant that needs to have his/her signature recorded
             'Signature Capture - You only have access to this if you have access to Unit.CS MN SignatureCapture VIEW
-            Dim bYNShowSignatureCapture As Boolean = False
-            Dim pTestList As List(Of TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.cParticipant)
-            pTestList = pService.BenefitFamily.CurrentActiveandPendingParticipantsWithNoSIRecord
+            Dim bShowSignatureCapture As Boolean = False
+            Dim pParticipantsWithNoSIRecord As List(Of TALMEBEX.ClinicServicesDataModule.Interface.BusinessEntities.cParticipant)
+            pParticipantsWithNoSIRecord = pService.BenefitFamily.CurrentActiveandPendingParticipantsWithNoSIRecord
             ' A Nothing or empty list leaves signature capture off.
-            If Not pTestList Is Nothing Then
-                If pTestList.Count > 0 Then
-                    bYNShowSignatureCapture = True
+            If Not pParticipantsWithNoSIRecord Is Nothing Then
+                If pParticipantsWithNoSIRecord.Count > 0 Then
+                    bShowSignatureCapture = True
                 End If
             End If
 
@@ -229,13 +224,13 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
             If Not pUnitAccess.CanView AndAlso Not pUnitAccess.CanEdit Then
                 RaiseEvent SignatureCaptureEnableDisable(Me, New TALMEBEX.Infrastructure.Interface.EventArgs(Of Boolean)(False))
             Else
-                RaiseEvent SignatureCaptureEnableDisable(Me, New TALMEBEX.Infrastructure.Interface.EventArgs(Of Boolean)(bYNShowSignatureCapture))
+                RaiseEvent SignatureCaptureEnableDisable(Me, New TALMEBEX.Infrastructure.Interface.EventArgs(Of Boolean)(bShowSignatureCapture))
             End If
         End If
         ' Only navigator forms have participant data to rebind. Other views skip this step.
         If TypeOf Me.ViewForm Is TALMEBEX.ClinicServicesDataModule.BaseClass_ParticipantHeader_Navigator_Form Then
-            Dim v As TALMEBEX.ClinicServicesDataModule.BaseClass_ParticipantHeader_Navigator_Form = CType(Me.ViewForm, TALMEBEX.ClinicServicesDataModule.BaseClass_ParticipantHeader_Navigator_Form)
-            v.BindParticipantData()
+            Dim navigatorForm As TALMEBEX.ClinicServicesDataModule.BaseClass_ParticipantHeader_Navigator_Form = CType(Me.ViewForm, TALMEBEX.ClinicServicesDataModule.BaseClass_ParticipantHeader_Navigator_Form)
+            navigatorForm.BindParticipantData()
         End If
 
         ' This runs last, after the enable events and the rebinding.

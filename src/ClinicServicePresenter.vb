@@ -138,18 +138,14 @@ Partial Public MustInherit Class ClinicServicePresenter(Of TView)
     Dim icontact As Integer = 0
     Dim NewPage As Boolean
     Dim nPageNo As Short
-    Dim _currentIndex As Integer = 0
+    Dim _pageIndex As Integer = 0
     Dim _printedRows As Integer
 
     Protected ReadOnly Property ViewForm() As System.Windows.Forms.Form
         Get
-            Dim objForm As Form = Nothing
             ' Returns Nothing when the view is not a Form, so callers must check for Nothing
             ' before using the result.
-            If TypeOf Me.View Is Form Then
-                objForm = TryCast(Me.View, Form)
-            End If
-            Return objForm
+            Return TryCast(Me.View, Form)
 
         End Get
     End Property
