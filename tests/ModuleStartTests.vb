@@ -1,6 +1,6 @@
 Imports TALMEBEX.Infrastructure.Interface
 ''' <summary>
-''' Jobs 1-3: the module loads into the shell, opens Clinic Services and follows clinic changes.
+''' The module loads into the shell, opens Clinic Services and follows clinic changes.
 ''' </summary>
 Public Class ModuleStartTests
 

@@ -2,7 +2,7 @@ Imports Microsoft.Practices.CompositeUI.EventBroker
 Imports TALMEBEX.Infrastructure.Interface
 
 ''' <summary>
-''' Jobs 8-18: the navigation tree, its security, selection and the family topics it follows.
+''' The navigation tree, its security, selection and the family topics it follows.
 ''' </summary>
 Public Class NavigationTests
 

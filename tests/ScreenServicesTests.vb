@@ -11,7 +11,7 @@ Imports TALMEBEX.ErrorMessageController.Interface.BusinessEntities
 Imports TALMEBEX.SecurityController.Interface.Services
 
 ''' <summary>
-''' A Clinic Services screen as other modules build one: it calls the base's protected jobs and
+''' A Clinic Services screen as other modules build one: it calls the base's protected members and
 ''' reads back the printout menu, messages and HIE data the module publishes.
 ''' </summary>
 Public Class ScreenPresenter
@@ -144,7 +144,7 @@ Partial Public Class ShellHarness
 End Class
 
 ''' <summary>
-''' Jobs 24-26 and 28-32: the screen base's printouts, FMNP receipt, R&amp;R signature capture, income
+''' The screen base's printouts, FMNP receipt, R&amp;R signature capture, income
 ''' guideline, permissions, certification, HIE and messages.
 ''' </summary>
 Public Class ScreenServicesTests

@@ -65,7 +65,7 @@ Partial Public Class ShellHarness
 End Class
 
 ''' <summary>
-''' Jobs 19-23 and 27: the screen base's menus, toolbar, header, recent families and save flow, through the stand-in screens.
+''' The screen base's menus, toolbar, header, recent families and save flow, through the stand-in screens.
 ''' </summary>
 Public Class ScreenTests
 

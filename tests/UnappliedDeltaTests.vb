@@ -1,7 +1,7 @@
 Imports System.IO
 Imports TALMEBEX.Infrastructure.Interface
 ''' <summary>
-''' Jobs 4-7: the View/Upload Unapplied Deltas screen asks the module for its handler, then shows
+''' The View/Upload Unapplied Deltas screen asks the module for its handler, then shows
 ''' stored errors and deltas and uploads edited XML.
 ''' </summary>
 Public Class UnappliedDeltaTests
